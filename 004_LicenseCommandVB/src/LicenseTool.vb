@@ -349,7 +349,7 @@ Module LicenseTool
                     If verbose Then
                         lineString = LicTableHeader()
                         For Index As Integer = 0 To thisFileLics.MaxIndex - 1
-                            If thisFileLics.Item(Index).LicIndex > 0 Then
+                            If thisFileLics(Index).LicIndex > 0 Then
                                 Console.WriteLine(LicenseLineString(lineString, Index, thisFileLics, thisTools))
                             End If
                         Next
