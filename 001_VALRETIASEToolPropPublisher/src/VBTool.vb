@@ -572,7 +572,7 @@ Module ToolBase
 
 	Friend Sub ReleaseCOM(ByVal this As Object)
 		' Release every COM object that is created.
-		If this IsNot Nothing Then
+		If this IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(this) Then
 			' ReleaseComObject decrements the runtime callable wrapper's count. Passing an object
 			' that is not a COM object throws ArgumentException.
 			System.Runtime.InteropServices.Marshal.ReleaseComObject(this)

@@ -364,7 +364,7 @@ Friend Module ToolBase
         ' SE has a problem with user controls releasing them correctly.  This can cause
         ' a delayed crash.  The only solution I have found is to release all user
         ' controls with direct references to a SE COM object.
-        If this Is Nothing = False Then
+        If this Is Nothing = False AndAlso Marshal.IsComObject(this) Then
             Marshal.ReleaseComObject(this)
             this = Nothing
         End If

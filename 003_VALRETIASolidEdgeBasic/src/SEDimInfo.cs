@@ -349,7 +349,7 @@ namespace VALRETIA.SolidEdge.Basic
 
     private void ReleaseCOM(object thisObject)
     {
-      if (thisObject != null)
+      if (thisObject != null && Marshal.IsComObject(thisObject))
       {
         Marshal.ReleaseComObject(thisObject);
       }

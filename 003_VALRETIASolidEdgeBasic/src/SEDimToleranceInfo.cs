@@ -2,7 +2,6 @@ using SolidEdgeFrameworkSupport_VALRETIA;
 using System;
 using System.Diagnostics;
 using System.Globalization;
-using VALRETIA.IO.Files.Special;
 using System.IO;
 
 namespace VALRETIA.SolidEdge.Basic
@@ -77,7 +76,9 @@ namespace VALRETIA.SolidEdge.Basic
 		public enum ToleranceClassReadMode
 		{
 			ReadTolOrHole = 0,
-			ReadShaft = 1
+			ReadShaft = 1,
+			Classes = ReadTolOrHole,
+			HoleShaft = ReadShaft
 		}
 
 		public SEDimToleranceInfo(Dimension SEDim, 
