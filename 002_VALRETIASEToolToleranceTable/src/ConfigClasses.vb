@@ -67,7 +67,7 @@ Friend Class MyProgramOptions
             If _GlobalPrefError Then
                 Msg = _Options.GlobalError
             ElseIf Not _GlobalPrefFound Then
-                Msg = VALRETIATool.VALRETIAToolRessourcesAlias.ToolNls.GetNLString("MessageText.NoPreferenceFile", R, _
+                Msg = VALRETIATool.ToolNls.GetNLString("MessageText.NoPreferenceFile", R, _
                                                                          _Options.GlobalFileName)
             Else
                 Msg = ""
@@ -217,7 +217,7 @@ Friend Class MyProgramOptions
             End Select
         Next
         If Not NewOpt Is Nothing Then _Options.AddGlobalOption(NewOpt)
-        MsgBox(VALRETIATool.VALRETIAToolRessourcesAlias.ToolNls.GetNLString("MessageText.WrongPreferenceVersion", ToPrefVersion, _
+        MsgBox(VALRETIATool.ToolNls.GetNLString("MessageText.WrongPreferenceVersion", ToPrefVersion, _
                                                                  UserPrefFilename, System.IO.Path.GetDirectoryName(TempFilename)), _
                MsgBoxStyle.Exclamation)
 

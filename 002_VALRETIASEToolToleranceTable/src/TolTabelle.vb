@@ -35,6 +35,7 @@ Module TolTabelle
     ''' </summary>
     Public Enum EPasTabSaveLocation
         NotFound
+        PreferencesFile = NotFound
         OnSheet
         OnBackgroundSheet
     End Enum
@@ -656,7 +657,7 @@ Module TolTabelle
 
         If TabAttributes.TablePreferences.AutoAlign Then
             ' Auto-docking needs the table's height for DimCount rows and its current width.
-            AutoDoc.GetAutoDockPosition(ThisSheet, TabAttributes, PosX, PosY, SETable.Row(DimCount), SETable.Width)
+            AutoDoc.GetAutoDockPosition(ThisSheet, TabAttributes, PosX, PosY, SETable.Height(DimCount), SETable.Width)
         Else
             Dim tmpSheetSetup = ThisSheet.SheetSetup
             Select Case TabAttributes.SelectPosWPF

@@ -114,7 +114,7 @@ Public Enum EPlanungsdaten25D
     NONE
 End Enum
 
-Namespace TolTablePreferences
+Namespace TolTablePreferencesEnums
 
     ''' <summary>
     ''' Start is 0 and Ende is 1. ConverterCornerSelection and MConverterEditDistance turn integer

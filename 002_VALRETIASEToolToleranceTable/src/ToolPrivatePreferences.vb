@@ -2,7 +2,7 @@
 ''' Window settings kept as an XML string. Defaults from the field initializers: floating, top 1,
 ''' left 1.
 ''' </summary>
-Friend Class ToolPrivatePreferences
+Public Class ToolPrivatePreferences
 
 
 

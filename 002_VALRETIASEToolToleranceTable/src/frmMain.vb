@@ -16,6 +16,16 @@ Partial Friend Class FrmMain
             AddHandler Me.VisibleChanged, AddressOf Form1_VisibleChanged
         End Sub
 
+        ''' <summary>
+        ''' When the dialog appears it takes the settings that the command prepared and shows them.
+        ''' </summary>
+        Private Sub Form1_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+            If Visible AndAlso FormTabAttributes Is Nothing Then
+                FormTabAttributes = CType(MyCommands.CurrentCommand.CmdDefinition.ToolSteps, Command1Steps).DisplayedTabAttributes
+                InitializeForm(MyCommands.CurrentCommand)
+            End If
+        End Sub
+
 #Region "Form-Ereignisse"
 
         Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

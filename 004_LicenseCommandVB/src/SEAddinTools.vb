@@ -85,12 +85,7 @@ Friend Class SEAddinTools
         For Each dllFile As String In Directory.GetFiles(_ToolPath, "*.dll")
             Try
                 Dim asm As Assembly = Assembly.LoadFrom(dllFile)
-                Dim infoType As Type = Nothing
-                Try
-                    infoType = asm.GetTypes().FirstOrDefault(Function(t) GetType(IPBUToolInfo).IsAssignableFrom(t) AndAlso Not t.IsAbstract)
-                Catch ex As ReflectionTypeLoadException
-                    infoType = ex.Types.FirstOrDefault(Function(t) t IsNot Nothing AndAlso GetType(IPBUToolInfo).IsAssignableFrom(t) AndAlso Not t.IsAbstract)
-                End Try
+                Dim infoType As Type = ToolInfoTypes(asm).FirstOrDefault()
                 If infoType Is Nothing Then Continue For
                 Dim info As IPBUToolInfo = CType(Activator.CreateInstance(infoType), IPBUToolInfo)
                 If _CultureResult <> "" Then info.SetLanguage(_CultureResult)
@@ -108,6 +103,23 @@ Friend Class SEAddinTools
             End Try
         Next
     End Sub
+
+    ''' <summary>The classes of a DLL that implement IPBUToolInfo; a type that cannot be loaded here is left out.</summary>
+    Private Shared Function ToolInfoTypes(asm As Assembly) As IEnumerable(Of Type)
+        Dim types As Type()
+        Try
+            types = asm.GetTypes()
+        Catch ex As ReflectionTypeLoadException
+            types = ex.Types
+        End Try
+        Return types.Where(Function(t)
+                               Try
+                                   Return t IsNot Nothing AndAlso GetType(IPBUToolInfo).IsAssignableFrom(t) AndAlso Not t.IsAbstract
+                               Catch notLoadable As TypeLoadException
+                                   Return False
+                               End Try
+                           End Function)
+    End Function
 
     Public Sub SetAllToolLicenses(lics As VALRETIATools_Licenses)
         For Each tool As SEAddinToolInfo In Values

@@ -100,6 +100,7 @@ namespace SolidEdgeAssembly_VALRETIA
         {
             _totals = Sum(_assembly);
             _stamp = Stamp(_assembly);
+            _assembly.Variables.SetPhysical(_totals[0], _totals[1], _totals[2]);
         }
 
         public void GetAssemblyPhysicalProperties(ref double Mass, ref double Volume, ref double Area, ref Array CenterOfGravity, ref Array CenterOfVolume,

@@ -2,7 +2,7 @@
 // variables, property sets and attribute sets - and the document file, a plain XML of the stand-in's own:
 // <Document Type="Draft|Part|SheetMetal|Assembly|SyncPart|SyncSheetMetal|SyncAssembly" GeometricVersion="n">
 //   <Unit Type="1" Units="17"/>   <DimStyle Name="ISO" PrimaryUnits="..."/>
-//   <Variable Name="L" Value="0.1" Formula="" UnitsType="1" Comment=""/>
+//   <Variable Name="L" Value="0.1" Formula="" UnitsType="1" Comment="" Expose="true" ExposeName=""/>
 //   <PropertySet Name="Custom"><Property Name="Author" Value="..." Type="String"/></PropertySet>
 //   ... then what the document kind holds (sheets; models; occurrences).
 using System;
@@ -305,6 +305,13 @@ namespace SolidEdgeFramework_VALRETIA
                    .Any(n => !string.IsNullOrEmpty(n) && string.Equals(n, name, StringComparison.OrdinalIgnoreCase));
         }
 
+        /// <summary>Sets the physical property variables (SI values), adding them when missing, as computing the properties does.</summary>
+        internal void SetPhysical(double mass, double volume, double area)
+        {
+            foreach (var (name, type, value) in new[] { ("Mass", 3, mass), ("Volume", 56, volume), ("Surface_Area", 13, area) })
+                ((Translate(name) as variable) ?? Add(name, "0", type)).Value = value;
+        }
+
         /// <summary>The value a formula sees for a name.</summary>
         internal double ValueOf(string name)
         {
@@ -325,6 +332,7 @@ namespace SolidEdgeFramework_VALRETIA
                 v.Formula = Xml.Str(e, "Formula");
                 v.SetComment(Xml.Str(e, "Comment"));
                 v.Expose = Xml.Bool(e, "Expose", true);
+                v.ExposeName = Xml.Str(e, "ExposeName");
                 List.Add(v);
             }
         }
@@ -337,6 +345,7 @@ namespace SolidEdgeFramework_VALRETIA
                                           new XAttribute("UnitsType", v.UnitsType), new XAttribute("Expose", v.Expose));
                 if (v.Formula.Length > 0) e.SetAttributeValue("Formula", v.Formula);
                 if (v.GetComment().Length > 0) e.SetAttributeValue("Comment", v.GetComment());
+                if (v.ExposeName.Length > 0) e.SetAttributeValue("ExposeName", v.ExposeName);
                 root.Add(e);
             }
         }
@@ -360,6 +369,8 @@ namespace SolidEdgeFramework_VALRETIA
         public string Name { get; }
         public int UnitsType { get; set; }
         public bool Expose { get; set; } = true;
+        /// <summary>The name of the file property an exposed variable is published as.</summary>
+        public string ExposeName { get; set; } = "";
         /// <summary>The formula the value follows; empty for a plain value.</summary>
         public string Formula { get; set; } = "";
 
@@ -414,7 +425,7 @@ namespace SolidEdgeFramework_VALRETIA
         public Properties Item(object Index)
         {
             return Index is string name ? List.FirstOrDefault(p => string.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
-                                        : Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
+                                        : base.Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
         }
 
         internal void Load(XElement root)
@@ -457,7 +468,7 @@ namespace SolidEdgeFramework_VALRETIA
         public Property Item(object Index)
         {
             return Index is string name ? List.FirstOrDefault(p => string.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
-                                        : Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
+                                        : base.Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
         }
 
         public Property Add(string Name, object Value)
@@ -491,7 +502,7 @@ namespace SolidEdgeFramework_VALRETIA
         /// <summary>The set of that name (or index), or null.</summary>
         public AttributeSet Item(object Index)
         {
-            return Index is string name ? List.FirstOrDefault(s => s.Name == name) : Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
+            return Index is string name ? List.FirstOrDefault(s => s.Name == name) : base.Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
         }
 
         public AttributeSet Add(string Name)
@@ -533,7 +544,7 @@ namespace SolidEdgeFramework_VALRETIA
         /// <summary>The attribute of that name (or index), or null.</summary>
         public AttributeItem Item(object Index)
         {
-            return Index is string name ? List.FirstOrDefault(a => a.Name == name) : Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
+            return Index is string name ? List.FirstOrDefault(a => a.Name == name) : base.Item(Convert.ToInt32(Index, CultureInfo.InvariantCulture));
         }
 
         public AttributeItem Add(string Name, object Value)

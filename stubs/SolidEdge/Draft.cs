@@ -5,7 +5,7 @@
 //          Background="Background1" BackgroundVisible="true" ActiveLayer="Default">
 //     <Layer Name="Default" Show="true" Locatable="true"/>  <Dimension .../>  <TextBox .../>
 //     <Group UserDefinedName="..."><TextBox .../></Group>  <Line2d .../>
-//     <DrawingView Name="Front" DrawingViewType="1" ScaleFactor="0.5" DisplayScale="false"><Layer .../></DrawingView>
+//     <DrawingView Name="Front" DrawingViewType="1" ScaleFactor="0.5" DisplayScale="false" X1="0.02" Y1="0.1" X2="0.15" Y2="0.2"><Layer .../></DrawingView>
 //     <AttributeSet Name="..."><Attribute Name="..." Value="..."/></AttributeSet>
 //   </Sheet>
 //   <Sheet Name="Background1" Section="Background"/>   <ModelLink File="part.par"/>
@@ -204,6 +204,16 @@ namespace SolidEdgeDraft_VALRETIA
         public bool DisplayScale { get; set; }
         /// <summary>The view's own sheet, with its own layers.</summary>
         public Sheet Sheet { get; }
+        /// <summary>The view's box on the sheet, from the document file.</summary>
+        public double X1 { get; set; }
+        public double Y1 { get; set; }
+        public double X2 { get; set; }
+        public double Y2 { get; set; }
+
+        public void Range(ref double x1, ref double y1, ref double x2, ref double y2)
+        {
+            x1 = X1; y1 = Y1; x2 = X2; y2 = Y2;
+        }
     }
 
     public class ModelLinks : StandInList<ModelLink> { }

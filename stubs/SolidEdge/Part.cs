@@ -217,6 +217,7 @@ namespace SolidEdgePart_VALRETIA
             Mass = Density * volume;
             RelativeAccuracyAchieved = Accuracy;
             Computed = new[] { Volume, Area, Mass, Density, Accuracy, _doc.GeometricVersion };
+            _doc.Variables.SetPhysical(Mass, Volume, Area);
             Status = 1;
         }
 
