@@ -189,7 +189,7 @@ Friend Module SE_AskProperties
          End If
          g_Logging.WriteLog("AskP", 4, "Do Custom action: " & DialogData.sCustomer)
          Try
-            Filename = PropertiesIntern.ReadProperty(Nothing, PropFields.Item(PosFilename).PropCol, PropFields.Item(PosFilename).PropName).Value
+            Filename = SE_PropMapping.PropertiesIntern.ReadProperty(Nothing, PropFields.Item(PosFilename).PropCol, PropFields.Item(PosFilename).PropName).Value
             ' InStr is 1-based, so firstPoint and secondPoint are one more than the 0-based
             ' Substring indexes.
             firstPoint = InStr(1, Filename, ".")
@@ -197,16 +197,16 @@ Friend Module SE_AskProperties
             If firstPoint > 0 And secondPoint > 0 Then
                If Filename.Substring(0, firstPoint - 1) = "15" Then
                   ' We make a reset first to avoid problems by irregular input, e.g. 15.1.12.A with positionno 1.A (empty reset needed!)
-                  PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, "")
+                  SE_PropMapping.PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, "")
                   ' Example: "15.012.A" gives firstPoint 3 and secondPoint 7. Substring(3, 3) is
                   ' "012", which CInt turns into "12". A segment that is not numeric throws, and
                   ' the field keeps the empty reset value.
-                  PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, CInt(Filename.Substring(firstPoint, secondPoint - firstPoint - 1)).ToString())
+                  SE_PropMapping.PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, CInt(Filename.Substring(firstPoint, secondPoint - firstPoint - 1)).ToString())
                ElseIf Filename.Substring(0, firstPoint - 1) = "16" Then
-                  PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, "")
+                  SE_PropMapping.PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, "")
                   ' Example: "16.3.B" gives firstPoint 3 and secondPoint 5. Substring(0, 4) is
                   ' "16.3", so the prefix and the first segment are kept.
-                  PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, Filename.Substring(0, secondPoint - 1))
+                  SE_PropMapping.PropertiesIntern.SetPropertyValue(PropFields.Item(PosPositionNo).PropCol, PropFields.Item(PosPositionNo).PropName, Filename.Substring(0, secondPoint - 1))
                End If
             End If
          Catch ex As System.Exception
@@ -307,14 +307,14 @@ Friend Module SE_AskProperties
                ' NoAsm and NoDft. sOldMaterial is the value SaveFormSpecialValues compares
                ' against.
                sOldMaterial = PartMaterialNameFromGlobal(oDocument)
-               Value = PropertiesIntern.ReadProperty(oDocument, .PropCol, .PropName).Value
+               Value = SE_PropMapping.PropertiesIntern.ReadProperty(oDocument, .PropCol, .PropName).Value
 
             Else
-               Value = PropertiesIntern.ReadProperty(oDocument, .PropCol, .PropName).Value
+               Value = SE_PropMapping.PropertiesIntern.ReadProperty(oDocument, .PropCol, .PropName).Value
                ' A filename-connected field is overwritten on the first save even if it already
                ' has a value. Later saves fill it only when empty.
                If .FilenameConnect And (Value = "" Or IsFirstSave) Then
-                  PropertiesIntern.SetPropertyValue(.PropCol, .PropName, DialogData.sNameFromFile)
+                  SE_PropMapping.PropertiesIntern.SetPropertyValue(.PropCol, .PropName, DialogData.sNameFromFile)
                End If
             End If
          End With

@@ -103,7 +103,7 @@ Friend Module SE_Physikalisch
         g_Logging.LoggingModule = "PHYS"
         g_Logging.WriteLog(2, "Begin set physical properties (Part)")
         ' If the cast fails, Nothing is passed and nothing is published.
-        SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework.SolidEdgeDocument), ForceRecalculation)
+        SetPartPhysicalAttributes = SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework.SolidEdgeDocument), ForceRecalculation)
         g_Logging.WriteLog(2, "End set physical properties (Part)")
         g_Logging.UnindentLog()
     End Function
@@ -113,7 +113,7 @@ Friend Module SE_Physikalisch
         g_Logging.IndentLog()
         g_Logging.LoggingModule = "PHYS"
         g_Logging.WriteLog(2, "Begin set physical properties (SheetMetal)")
-        SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework.SolidEdgeDocument), ForceRecalculation)
+        SetPartPhysicalAttributes = SetPartDocPhysicalAttributes(TryCast(oDoc, SolidEdgeFramework.SolidEdgeDocument), ForceRecalculation)
         g_Logging.WriteLog(2, "End set physical properties (SheetMetal)")
         g_Logging.UnindentLog()
 
@@ -441,13 +441,13 @@ BypassUpdate:
             Dim ct2 As Integer
             Dim ct3 As Integer
             Dim ct4 As Integer
-            Dim isMulti As Boolean = IsMultiBody(oDocument, ct1, ct2, ct3, ct4, False)
+            Dim isMulti As Boolean = Multibody.IsMultiBody(oDocument, ct1, ct2, ct3, ct4, False)
 
             ' Physical properties are only read when IsMultiBody reports ct1 or ct2 above zero.
             ' Otherwise the function returns False with all values left at 0.
             If ct1 > 0 Or ct2 > 0 Then
                 Dim oModels As SolidEdgePart.Models
-                oModels = GetDesignModels(CType(oDocument, SolidEdgeFramework.SolidEdgeDocument))
+                oModels = Multibody.GetDesignModels(CType(oDocument, SolidEdgeFramework.SolidEdgeDocument))
 
                 Dim rho1 As Double = dPartDensity
                 Dim acc1 As Double = AccuracyValue

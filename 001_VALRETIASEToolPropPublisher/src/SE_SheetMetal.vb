@@ -164,7 +164,7 @@ Module SE_SheetMetal
             ' IsMultiBody fills the folded and flat body counts, their active indexes and the
             ' flat-active flag through its ByRef arguments. The branches below rely on these
             ' values, not only on the returned flag.
-            Dim hasSheetmetal = Multibody.IsMultiBody(oDoc, lFoldedCount, lFoldedActive, lFlatCount, lFlatActive, bFlatActive)
+            Dim hasSheetmetal = Multibody.IsMultiBody(oDoc, lFoldedActive, lFoldedCount, lFlatActive, lFlatCount, bFlatActive)
             Dim bGetSheetMetalProps As Boolean
 
             If hasSheetmetal Then

@@ -598,7 +598,7 @@ Public Class VALRETIATool
                 ' with a revision whose first status entry is empty get material mapping.
                 ' Documents without a RevisionID are not mapped either, because Tryatopen
                 ' stays False.
-                If _TCConnection >= SE_Teamcenter.ETCMode.TCRefFile Then
+                If _TCConnection >= SE_Teamcenter.ETCMode.TeamcenterOn Then
                     g_Logging.WriteLog("EVNT", LogLevels.Dialog, LogLevels.General, "Teamcenter ON")
                     Tryatopen = False
                     Dim ixfKey As New SE_Teamcenter.IxfInfo(owneddoc.FullName)

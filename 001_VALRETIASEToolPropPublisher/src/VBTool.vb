@@ -65,11 +65,11 @@ Module SplitValueProperties
 						' default of 0. Every converted length then becomes 0 while the unit name
 						' is still written.
 						Select Case .EnumValue
-							Case ToolOptionsValues.LengthUnits.METERS
+							Case ToolOptionsValues.LengthUnits.mm
 								.Factor = 1000
-							Case ToolOptionsValues.LengthUnits.CENTIMETER
+							Case ToolOptionsValues.LengthUnits.cm
 								.Factor = 100
-							Case ToolOptionsValues.LengthUnits.MILLIMETER
+							Case ToolOptionsValues.LengthUnits.m
 								.Factor = 1
 						End Select
 					End With
@@ -83,9 +83,9 @@ Module SplitValueProperties
 						.Name = sConfigUnit
 						.EnumValue = GetByEnumDescription(MassEnum, sConfigUnit)
 						Select Case .EnumValue
-							Case ToolOptionsValues.MassUnits.gramm
+							Case ToolOptionsValues.MassUnits.kg
 								.Factor = 1
-							Case ToolOptionsValues.MassUnits.kilogramm
+							Case ToolOptionsValues.MassUnits.g
 								.Factor = 1000
 						End Select
 					End With
@@ -99,15 +99,15 @@ Module SplitValueProperties
 						.Name = sConfigUnit
 						.EnumValue = GetByEnumDescription(VolumeEnum, sConfigUnit)
 						Select Case .EnumValue
-							Case ToolOptionsValues.VolumeUnits.cubic_meters
+							Case ToolOptionsValues.VolumeUnits.mm3
 								' 1000 ^ 3 is evaluated as a Double, 1e9. A value of 0.002 times
 								' this factor gives 2000000 before rounding.
 								.Factor = 1000 ^ 3
-							Case ToolOptionsValues.VolumeUnits.cubic_centimeters
+							Case ToolOptionsValues.VolumeUnits.cm3
 								.Factor = 1000 ^ 2
-							Case ToolOptionsValues.VolumeUnits.cubic_millimeters
+							Case ToolOptionsValues.VolumeUnits.dm3
 								.Factor = 1000
-							Case ToolOptionsValues.VolumeUnits.liter
+							Case ToolOptionsValues.VolumeUnits.m3
 								.Factor = 1
 						End Select
 					End With
@@ -121,11 +121,11 @@ Module SplitValueProperties
 						.Name = sConfigUnit
 						.EnumValue = GetByEnumDescription(SurfaceEnum, sConfigUnit)
 						Select Case .EnumValue
-							Case ToolOptionsValues.SurfaceUnits.square_meter
+							Case ToolOptionsValues.SurfaceUnits.mm2
 								.Factor = 1000 ^ 2
-							Case ToolOptionsValues.SurfaceUnits.square_centimeter
+							Case ToolOptionsValues.SurfaceUnits.cm2
 								.Factor = 100 ^ 2
-							Case ToolOptionsValues.SurfaceUnits.square_millimeter
+							Case ToolOptionsValues.SurfaceUnits.m2
 								.Factor = 1
 						End Select
 					End With
@@ -139,15 +139,15 @@ Module SplitValueProperties
 						.Name = sConfigUnit
 						.EnumValue = GetByEnumDescription(VelocityEnum, sConfigUnit)
 						Select Case .EnumValue
-							Case ToolOptionsValues.VelocityUnits.meter_per_minute
+							Case ToolOptionsValues.VelocityUnits.mm_s
 								.Factor = 1000
-							Case ToolOptionsValues.VelocityUnits.centimeter_per_second
+							Case ToolOptionsValues.VelocityUnits.mm_min
 								' 1000 / 60 is about 16.6667. A value of 3 becomes 50 before
 								' rounding.
 								.Factor = 1000 / 60
-							Case ToolOptionsValues.VelocityUnits.millimeter_per_second
+							Case ToolOptionsValues.VelocityUnits.m_s
 								.Factor = 1
-							Case ToolOptionsValues.VelocityUnits.millimeter_per_minute
+							Case ToolOptionsValues.VelocityUnits.m_min
 								.Factor = 1 / 60
 						End Select
 					End With
@@ -161,9 +161,9 @@ Module SplitValueProperties
 						.Name = sConfigUnit
 						.EnumValue = GetByEnumDescription(TimeEnum, sConfigUnit)
 						Select Case .EnumValue
-							Case ToolOptionsValues.TimeUnits.Second
+							Case ToolOptionsValues.TimeUnits.s
 								.Factor = 1
-							Case ToolOptionsValues.TimeUnits.Minute
+							Case ToolOptionsValues.TimeUnits.min
 								.Factor = 1 / 60
 						End Select
 					End With
@@ -608,7 +608,7 @@ End Module
 ''' </summary>
 ''' <remarks></remarks>
 Public Class VALRETIAToolInfo
-	Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo
+	Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo
 
 	''' <summary>
 	''' These defaults apply until SetMyLanguage replaces them with the translated texts.
@@ -628,7 +628,7 @@ Public Class VALRETIAToolInfo
 	''' language file the files are not read or changed. If you want to use a coustom language change the
 	''' language file priority in the registration routine.
 	''' </remarks>
-	Public Function GetLanguage() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetLanguage
+	Public Function GetLanguage() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetLanguage
 		' The language is loaded only on the first call. Later calls return the cached culture
 		' even if the language files have changed since.
 		If m_Nls Is Nothing Then
@@ -647,7 +647,7 @@ Public Class VALRETIAToolInfo
 	''' <remarks>
 	''' This overload is not used in most cases.
 	''' </remarks>
-	Public Sub SetLanguage(ByVal Language As String) Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.SetLanguage
+	Public Sub SetLanguage(ByVal Language As String) Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.SetLanguage
 		' Unlike GetLanguage, this always reloads the language, reusing the existing NLS instance.
 		If m_Nls Is Nothing Then
 			m_Nls = New VALRETIA.Framework.Text.NLS
@@ -668,7 +668,7 @@ Public Class VALRETIAToolInfo
 	''' - should end with an expression for the actual version (15, r2, r3,...) if
 	'''   the name is included in a Solid Edge command (in command.xml) file.
 	''' </remarks>
-	Public Function GetToolShortName() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolShortName
+	Public Function GetToolShortName() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolShortName
 
 		Return ToolBase.MY_SHORT_NAME
 
@@ -679,7 +679,7 @@ Public Class VALRETIAToolInfo
 	''' </summary>
 	''' <returns>Name of the tool as it is displayed in the Add-In menu in Solid Edge.</returns>
 	''' <remarks></remarks>
-	Public Function GetToolName() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolName
+	Public Function GetToolName() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolName
 
 		Return m_ToolName
 
@@ -690,7 +690,7 @@ Public Class VALRETIAToolInfo
 	''' </summary>
 	''' <returns>Description of the tool as it is displayed in the Add-In manager in Solid Edge.</returns>
 	''' <remarks></remarks>
-	Public Function GetToolDescription() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolDescription
+	Public Function GetToolDescription() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolDescription
 
 		Return m_ToolDescription
 
@@ -702,7 +702,7 @@ Public Class VALRETIAToolInfo
 	''' </summary>
 	''' <returns>An integer for the tool index or 0 if the tool index is undefined.</returns>
 	''' <remarks>This int is used to identify your tool over some Solid Edge API calls</remarks>
-	Public Function GetToolIndex() As Integer Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolIndex
+	Public Function GetToolIndex() As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolIndex
 
 		Return ToolBase.MY_TOOL_INDEX
 
@@ -722,7 +722,7 @@ Public Class VALRETIAToolInfo
 	''' A unique tool key for your tool.
 	''' </returns>
 	''' <remarks>This same key will be used to be added to the Solid Edge Addins key</remarks>
-	Public Function GetToolKey() As String Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolKey
+	Public Function GetToolKey() As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolKey
 
 		Return ToolBase.MY_TOOL_UID
 
@@ -735,7 +735,7 @@ Public Class VALRETIAToolInfo
 	''' </summary>
 	''' <returns>Solid Edge version as integer</returns>
 	''' <remarks>This version value will be used to set the SE registry path (see above)</remarks>
-	Public Function GetToolSEVersion() As Integer Implements VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolSEVersion
+	Public Function GetToolSEVersion() As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUToolInfo.GetToolSEVersion
 
 		Return ToolBase.MY_SE_VERSION
 

@@ -176,7 +176,8 @@ namespace SolidEdgeFramework_VALRETIA
             return doc;
         }
 
-        /// <summary>Creates a new, never saved document of a type named as in the files: Draft, Part, SheetMetal, Assembly, SyncPart, ...</summary>
+        /// <summary>Creates a new, never saved document of a type named as in the files: Draft, Part, SheetMetal, Assembly, SyncPart, ...;
+        /// it is the active document when AfterNewDocumentOpen is raised.</summary>
         public SolidEdgeDocument Add(string DocumentType)
         {
             _newCount++;
@@ -185,8 +186,8 @@ namespace SolidEdgeFramework_VALRETIA
             doc.SetFile(null, DocumentType + _newCount + doc.Extension);
             doc.Load(root);
             List.Add(doc);
-            _app.Events.OnAfterNewDocumentOpen(doc);
             _app.SetActive(doc);
+            _app.Events.OnAfterNewDocumentOpen(doc);
             return doc;
         }
 
