@@ -567,7 +567,7 @@ Friend Class PropDialog
         Dim NextCellPosition As TableLayoutPanelCellPosition = InnerTableLayout.GetPositionFromControl(BtnGetFromFilename)
         Dim dataControl As TextBox = InnerTableLayout.GetControlFromPosition(1, NextCellPosition.Row)
 
-        If GConfigMain.EnablePropertyMapping Then
+        If GConfigMain.EnablePropertyMapping And SE_AskProperties.PropFields(NextCellPosition.Row).MapIndex >= 0 Then
 
             Dim newValue As String = SE_PropMapping.CalculateMapping(SE_AskProperties.PropFields(NextCellPosition.Row).MapIndex, Nothing)
             ' If there is no mapping result, the name taken from the file name is used, as it is

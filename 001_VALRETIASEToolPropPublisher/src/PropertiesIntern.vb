@@ -281,8 +281,8 @@ Friend Class PropertiesIntern
             Or (oDoc.Type = SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSyncSheetMetalDocument) Then
 
             Try
-                CType(oDoc, SheetMetalDocument).GetGlobalParameter( _
-                    SolidEdgePart_VALRETIA.SheetMetalGlobalConstants.igSheetMetalMaterial, varExistingMaterial)
+                CType(oDoc, SheetMetalDocument).SetGlobalParameter( _
+                    SolidEdgePart_VALRETIA.SheetMetalGlobalConstants.igSheetMetalMaterial, MatName)
 
             Catch ex As Exception
             End Try

@@ -24,6 +24,7 @@ Friend Module SE_AskProperties
       Dim Index As Integer
 
       GConfig = MyConfig
+      PropFields.Clear()
 
       With GConfig.GlobalConfigExtended
          ShowFavoriteMaterials = .ShowFavoriteMaterials

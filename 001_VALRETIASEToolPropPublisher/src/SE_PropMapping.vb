@@ -34,7 +34,7 @@ Module SE_PropMapping
         i = 1
         m = ConfExt.PropertyMappings.Count
         ' ReDim without Preserve discards the mappings of an earlier call.
-        If (m > 0) Then ReDim aMappings(m - 1)
+        ReDim aMappings(m - 1)
         For i = 0 To m - 1
             ' Validity is tracked per mapping; a bad entry does not block the others.
             ok = True ' init per mapping

@@ -148,7 +148,7 @@ Friend Module SE_Teamcenter
       Public ReadOnly Property RevisionStatus() As String
          Get
             Dim result As String = ""
-            If (_RevisionReleaseStatus.Count > 0) Then
+            If (_RevisionReleaseStatus IsNot Nothing AndAlso _RevisionReleaseStatus.Count > 0) Then
                result = _RevisionReleaseStatus.Item(0)
                If (_RevisionReleaseStatus.Count > 1) Then
                   For I As Integer = 1 To _RevisionReleaseStatus.Count - 1

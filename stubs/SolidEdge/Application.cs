@@ -86,6 +86,7 @@ namespace SolidEdgeFramework_VALRETIA
         {
             Documents = new Documents(this);
             _materials = new MatTable(this);
+            SolidEdgeTCE = new SolidEdgeTCE(this);
         }
 
         /// <summary>The folder beside the stand-in assembly that holds the installation's data files.</summary>
@@ -104,7 +105,7 @@ namespace SolidEdgeFramework_VALRETIA
         public bool ScreenUpdating { get; set; } = true;
         public int WindowState { get; set; }
         public int hWnd => 0;
-        public SolidEdgeTCE SolidEdgeTCE { get; } = new SolidEdgeTCE();
+        public SolidEdgeTCE SolidEdgeTCE { get; }
 
         public void Activate() { }
         public void DoIdle() { }
@@ -287,18 +288,30 @@ namespace SolidEdgeFramework_VALRETIA
         public object Application { get; }
     }
 
-    /// <summary>Teamcenter queries; this session runs without Teamcenter, so it is never in Teamcenter mode.</summary>
+    /// <summary>
+    /// Teamcenter queries. The session is in Teamcenter mode while a document from Teamcenter is open (its file names the
+    /// Teamcenter version: &lt;Document Teamcenter="13.3"&gt;); that document's folder is the cache.
+    /// </summary>
     public class SolidEdgeTCE
     {
-        public void GetTeamCenterMode(ref bool IsTCMode) => IsTCMode = false;
+        private readonly Application _app;
+
+        internal SolidEdgeTCE(Application app)
+        {
+            _app = app;
+        }
+
+        private SolidEdgeDocument Managed => _app.Documents.List.FirstOrDefault(d => d.TeamcenterVersion != null);
+
+        public void GetTeamCenterMode(ref bool IsTCMode) => IsTCMode = Managed != null;
 
         public void GetTeamcenterVersion(ref string Version, ref string Revision)
         {
-            Version = "";
+            Version = Managed?.TeamcenterVersion ?? "";
             Revision = "";
         }
 
-        public void GetPDMCachePath(ref string Path) => Path = "";
+        public void GetPDMCachePath(ref string Path) => Path = Managed?.Path ?? "";
 
         public void GetDocumentUID(string FilePath, ref string ItemID, ref string RevID)
         {

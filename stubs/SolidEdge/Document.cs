@@ -1,6 +1,6 @@
 // Stand-in for Solid Edge (the host is not rebuilt): what every document has - its file, units,
 // variables, property sets and attribute sets - and the document file, a plain XML of the stand-in's own:
-// <Document Type="Draft|Part|SheetMetal|Assembly|SyncPart|SyncSheetMetal|SyncAssembly" GeometricVersion="n">
+// <Document Type="Draft|Part|SheetMetal|Assembly|SyncPart|SyncSheetMetal|SyncAssembly" GeometricVersion="n" [Teamcenter="version"]>
 //   <Unit Type="1" Units="17"/>   <DimStyle Name="ISO" PrimaryUnits="..."/>
 //   <Variable Name="L" Value="0.1" Formula="" UnitsType="1" Comment="" Expose="true" ExposeName=""/>
 //   <PropertySet Name="Custom"><Property Name="Author" Value="..." Type="String"/></PropertySet>
@@ -46,6 +46,8 @@ namespace SolidEdgeFramework_VALRETIA
         public PropertySets Properties { get; }
         /// <summary>Counts the changes of geometry and material.</summary>
         public int GeometricVersion { get; internal set; }
+        /// <summary>The Teamcenter version the document came from; null for a local file.</summary>
+        internal string TeamcenterVersion { get; private set; }
 
         internal abstract string Extension { get; }
 
@@ -128,6 +130,7 @@ namespace SolidEdgeFramework_VALRETIA
         internal void Load(XElement root)
         {
             GeometricVersion = Xml.Int(root, "GeometricVersion");
+            TeamcenterVersion = Xml.Str(root, "Teamcenter", null);
             UnitsOfMeasure.Load(root);
             foreach (XElement e in root.Elements("DimStyle"))
             {
@@ -145,6 +148,7 @@ namespace SolidEdgeFramework_VALRETIA
         {
             XElement root = new XElement("Document", new XAttribute("Type", Type.ToString().Substring(2, Type.ToString().Length - 10)));
             root.SetAttributeValue("GeometricVersion", GeometricVersion);
+            root.SetAttributeValue("Teamcenter", TeamcenterVersion);
             UnitsOfMeasure.Save(root);
             foreach (DimStyle style in AllDimensions.Select(d => d.Style).Concat(DimStyles.Values).GroupBy(s => s.Name).Select(g => g.First()))
             {

@@ -1,4 +1,5 @@
 Imports Xunit
+Imports System.Windows.Forms
 
 ''' <summary>
 ''' The Property Publisher's jobs, driven as in Solid Edge: the stand-in's document events start the
@@ -147,5 +148,178 @@ Public Class PropPublisherTests
         Assert.Null(ToolSession.Prop(part, "MassNumber"))
         session.Run(Sub() part.Save())
         Assert.Equal("0.785", ToolSession.Prop(part, "MassNumber"))
+    End Sub
+
+    ' The property dialog, property mapping, material at opening and the Teamcenter state.
+
+    ''' <summary>Starts the tool with the example host's preferences of that name (Dialog, Mapping) and the settings.</summary>
+    Private Sub Initialize(example As String, ParamArray settings() As String)
+        session.Prefs = IO.Path.Combine(ToolSession.Root, "examples", "ToolHost", example, "AdvProp.xml")
+        session.Initialize(settings)
+    End Sub
+
+    Private Shared Function Summary(doc As Object, name As String) As String
+        Dim p As Object = doc.Properties.Item("SummaryInformation").Item(name)
+        Return If(p Is Nothing, Nothing, CStr(p.Value))
+    End Function
+
+    Private Function Material(doc As Object) As String
+        Dim name As String = Nothing
+        session.App.GetMaterialTable().GetCurrentMaterialName(doc, name)
+        Return name
+    End Function
+
+    <Fact>
+    Public Sub SavingShowsTheDialogWithTheFieldsAndWritesWhatIsEnteredOnceTheMandatoryFieldIsFilled()
+        Initialize("Dialog")
+        Dim part As Object = session.Open("block.par")
+        Dim shown As String() = Nothing
+        session.DialogSteps.Enqueue(Sub(d)
+                                        Dim fields As Control() = ToolSession.Fields(d)
+                                        shown = fields.Select(Function(c) c.Text).Concat(CType(fields(3), ComboBox).Items.Cast(Of String)).ToArray()
+                                        fields(0).Text = ""
+                                        ToolSession.Click(d, "BtnOK")
+                                    End Sub)
+        session.DialogSteps.Enqueue(Sub(d)
+                                        Dim fields As Control() = ToolSession.Fields(d)
+                                        fields(0).Text = "Bracket"
+                                        fields(1).Text = "P-9"
+                                        CType(fields(3), ComboBox).SelectedItem = "Aluminum"
+                                        ToolSession.Click(d, "BtnOK")
+                                    End Sub)
+        session.Run(Sub() part.Save())
+        Assert.Equal({"Block", "P-7", "P-7-Block", "Steel", "Steel", "Stainless Steel", "Aluminum", "Copper", "Brass"}, shown)
+        Assert.Equal({"Please fill in the field ""Title""."}, session.Messages)
+        Assert.Empty(session.DialogSteps)
+        Assert.Equal({"Bracket", Environment.UserName, "P-9", "P-9-Bracket", "Aluminum"},
+                     {Summary(part, "Title"), Summary(part, "Author"), ToolSession.Prop(part, "Project"), ToolSession.Prop(part, "DrawingNumber"), Material(part)})
+    End Sub
+
+    <Fact>
+    Public Sub ADraftsDialogTakesTheModelsValuesAndTheFileNameButtonTheFieldsMapping()
+        Initialize("Dialog")
+        Dim draft As Object = session.Open("drawing.dft")
+        Dim shown As New List(Of String)
+        session.DialogSteps.Enqueue(Sub(d)
+                                        Dim fields As Control() = ToolSession.Fields(d)
+                                        shown.AddRange(fields.Select(Function(c) c.Text & If(c.Enabled, "", " (off)")))
+                                        fields(0).Text = "Other"
+                                        fields(1).Text = ""
+                                        ToolSession.Click(d, "BtnFrom3D")
+                                        shown.AddRange({fields(0).Text, fields(1).Text})
+                                        fields(1).Text = "P-9"
+                                        ToolSession.Click(d, "BtnGetFromFilename")
+                                        shown.Add(fields(2).Text)
+                                        ToolSession.Click(d, "BtnOK")
+                                    End Sub)
+        session.Run(Sub() draft.Save())
+        Assert.Equal({"Block", "P-7", "drawing", "Steel (off)", "Block", "P-7", "P-9-Block"}, shown)
+        Assert.Equal({"Block", "P-9", "P-9-Block"}, {Summary(draft, "Title"), ToolSession.Prop(draft, "Project"), ToolSession.Prop(draft, "DrawingNumber")})
+    End Sub
+
+    <Fact>
+    Public Sub SavingAndTheFilePropertiesAndUploadCommandsMapPropertiesAndAFirstSaveSetsTheAuthorFromTheUserTable()
+        Initialize("Mapping", "ToolGlobalPropertiesExtended/User=<UserTranslation><WindowsUserName>" & Environment.UserName &
+                              "</WindowsUserName><TranslatedUserName>Jane Doe</TranslatedUserName></UserTranslation>")
+        Dim part As Object = session.Answering(Function() session.App.Documents.Add("Part"))
+        part.Properties.Item("SummaryInformation").Add("Title", "Pin")
+        part.Properties.Item("Custom").Add("Project", "P-7")
+        session.App.GetMaterialTable().ApplyMaterial(part, "Steel")
+        session.Run(Sub() part.SaveAs(IO.Path.Combine(session.Folder, "pin.par")))
+        Assert.Equal({"Pin (Steel)", "ACME", "Jane Doe"}, {ToolSession.Prop(part, "Description"), ToolSession.Prop(part, "Customer"), Summary(part, "Author")})
+        part.Properties.Item("SummaryInformation").Item("Author").Value = "J. Smith"
+        part.Properties.Item("SummaryInformation").Item("Title").Value = "Bolt"
+        session.Run(Sub() session.App.StartCommand(10146))
+        Assert.Equal({"Bolt (Steel)", "J. Smith"}, {ToolSession.Prop(part, "Description"), Summary(part, "Author")})
+        part.Properties.Item("SummaryInformation").Item("Title").Value = "Nut"
+        session.Run(Sub() session.App.StartCommand(33138))
+        Assert.Equal("Nut (Steel)", ToolSession.Prop(part, "Description"))
+    End Sub
+
+    <Fact>
+    Public Sub OpeningAppliesTheMappedMaterialUnderTeamcenterOnlyToAnUnreleasedRevision()
+        Initialize("Mapping")
+        Dim materials As New List(Of String)
+        Dim block As Object = session.Open("block.par")
+        materials.Add(Material(block))
+        materials.Add(Material(session.Open("released.par")))
+        session.Run(Sub() block.Close())
+        materials.Add(Material(session.Open("block.par")))
+        materials.Add(Material(session.Open("shaft.par")))
+        Assert.Equal({"Aluminum", "Steel", "Steel", "Aluminum"}, materials)
+    End Sub
+
+    <Fact>
+    Public Sub TheTeamcenterStateIsReadAtStartAtOpeningAndWhenTheActiveDocumentChanges()
+        session.Initialize()
+        Dim state As Func(Of String) = Function() session.Tool.GetType().GetField("_TCConnection", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(session.Tool).ToString()
+        Assert.Equal("TeamcenterOff", state())
+        Dim shaft As Object = session.Open("shaft.par")
+        Assert.Equal("UserLoggedIn", state())
+        session.Tool.InitializeToolEx("en-US", session.App, session.Folder)
+        Assert.Equal("UserLoggedIn", state())
+        shaft.Close()
+        Assert.Equal("TeamcenterOff", state())
+    End Sub
+
+    <Fact>
+    Public Sub MappingConditionsAndTemplates()
+        Initialize("Mapping", "ToolGlobalPropertiesExtended/PropertyMappings=" &
+                   "<MappingDefinition><KeyProperty>!Custom|Project</KeyProperty><Mapping>Custom|A:no project</Mapping></MappingDefinition>" &
+                   "<MappingDefinition><KeyProperty>!Custom|Missing</KeyProperty><Mapping>Custom|B:&lt;(STDP2)Custom|RawMaterial&gt;</Mapping></MappingDefinition>" &
+                   "<MappingDefinition><KeyProperty>Custom|Project|{==}|SummaryInformation|Title</KeyProperty><Mapping>Custom|C:same</Mapping></MappingDefinition>" &
+                   "<MappingDefinition><KeyProperty>Custom|Project|*</KeyProperty><Mapping>Custom|D|double:&lt;Custom|DiameterNumber&gt;</Mapping></MappingDefinition>" &
+                   "<MappingDefinition><KeyProperty>Custom|Project|P-8</KeyProperty><Mapping>Custom|E:P-8</Mapping></MappingDefinition>" &
+                   "<MappingDefinition><KeyProperty/><Mapping>Custom|F:&lt;Custom|Missing&gt; &lt;Project&gt;</Mapping></MappingDefinition>")
+        Dim part As Object = Save("block.par")
+        Assert.Equal({Nothing, "6061", Nothing, "12", Nothing, Nothing}, Props(part, "A", "B", "C", "D", "E", "F"))
+        Assert.IsType(Of Double)(part.Properties.Item("Custom").Item("D").Value)
+    End Sub
+
+    <Fact>
+    Public Sub ConfiguredAgainWithoutMappingsTheDialogStillOpensAndItsFileNameButtonTakesTheFileName()
+        Initialize("Dialog")
+        Dim prefs As XDocument = XDocument.Load(IO.Path.Combine(session.Folder, "AdvProp.xml"))
+        prefs.Root.Element("ToolGlobalPropertiesExtended").Element("PropertyMappings").RemoveNodes()
+        prefs.Save(IO.Path.Combine(session.Folder, "AdvProp.xml"))
+        Assert.True(session.Tool.InitializeToolEx("en-US", session.App, session.Folder))
+        Dim part As Object = session.Open("block.par")
+        session.DialogSteps.Enqueue(Sub(d)
+                                        ToolSession.Fields(d)(2).Text = "x"
+                                        ToolSession.Click(d, "BtnGetFromFilename")
+                                        ToolSession.Click(d, "BtnOK")
+                                    End Sub)
+        session.Run(Sub() part.Save())
+        Assert.Empty(session.DialogSteps)
+        Assert.Equal("block", ToolSession.Prop(part, "DrawingNumber"))
+    End Sub
+
+    <Fact>
+    Public Sub AMatchingKeyOfANoDialogMappingSavesWithoutTheDialog()
+        Initialize("Dialog", "ToolGlobalPropertiesExtended/PropertyMappings=<MappingDefinition><KeyProperty>Custom|Project|P-7</KeyProperty>" &
+                   "<Mapping>Custom|DrawingNumber:&lt;Custom|Project&gt;</Mapping><NoDialogWhenKeyMatch>true</NoDialogWhenKeyMatch></MappingDefinition>")
+        session.DialogSteps.Enqueue(Sub(d) ToolSession.Click(d, "BtnOK"))
+        Dim part As Object = Save("block.par")
+        Assert.Single(session.DialogSteps)
+        Assert.Equal({"P-7", Nothing}, {ToolSession.Prop(part, "DrawingNumber"), Summary(part, "Author")})
+    End Sub
+
+    <Fact>
+    Public Sub MaterialEmptyTextsRemoveTheMaterialAndReadAsNoMaterial()
+        Initialize("Mapping")
+        Dim part As Object = session.Open("block.par")
+        part.Properties.Item("Custom").Item("RawMaterial").Value = "-"
+        session.Run(Sub() part.Save())
+        Assert.Equal({"-", "Block (Aluminum)"}, {Material(part), ToolSession.Prop(part, "Description")})
+        part.Properties.Item("SummaryInformation").Item("Title").Value = "Pin"
+        session.Run(Sub() part.Save())
+        Assert.Equal("Block (Aluminum)", ToolSession.Prop(part, "Description"))
+        session.Run(Sub() session.App.StartCommand(11325))
+        session.Run(Sub() part.Save())
+        Assert.Equal("Pin ()", ToolSession.Prop(part, "Description"))
+        Dim sheet As Object = session.Open("sheet.psm")
+        sheet.Properties.Item("Custom").Add("RawMaterial", "-")
+        session.Run(Sub() sheet.Save())
+        Assert.Equal("-", Material(sheet))
     End Sub
 End Class

@@ -20,9 +20,13 @@ Friend Class ToolSession
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly App As New SolidEdgeFramework_VALRETIA.Application()
     Public Answer As String = "OK"
+    Public Prefs As String = Path.Combine(Root, "install", "GlobalPrefs", "AdvProp.xml")
+    ''' <summary>What the user does in the property dialog, a step each time it waits; with none left, Cancel.</summary>
+    Public ReadOnly DialogSteps As New Queue(Of Action(Of Form))
     Public Info As IPBUToolInfo
     Public Tool As IPBUTool
     Private WithEvents AnswerTimer As New Timer With {.Interval = 50}
+    Private stepRunning As Boolean
 
     Private Shared Function FindRoot() As String
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
@@ -33,8 +37,8 @@ Friend Class ToolSession
     End Function
 
     ''' <summary>
-    ''' Starts the tool. Settings "Section/Option=value" change the shipped AdvProp.xml; Nothing
-    ''' leaves the global folder without it.
+    ''' Starts the tool. Settings "Section/Option=value" (a list: its elements) change Prefs, the
+    ''' shipped AdvProp.xml unless the test names another; Nothing leaves the global folder without it.
     ''' </summary>
     Public Function Initialize(ParamArray settings() As String) As Boolean
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Folder)
@@ -42,10 +46,12 @@ Friend Class ToolSession
             IO.File.Copy(file, Path.Combine(Folder, Path.GetFileName(file)))
         Next
         If settings IsNot Nothing Then
-            Dim prefs As XDocument = XDocument.Load(Path.Combine(Root, "install", "GlobalPrefs", "AdvProp.xml"))
+            Dim prefs As XDocument = XDocument.Load(Me.Prefs)
             For Each setting As String In settings
-                Dim parts As String() = setting.Split("/"c, "="c)
-                prefs.Root.Element(parts(0)).SetElementValue(parts(1), parts(2))
+                Dim parts As String() = setting.Split({"/"c, "="c}, 3)
+                Dim isList As Boolean = parts(2).StartsWith("<")
+                prefs.Root.Element(parts(0)).SetElementValue(parts(1), If(isList, "", parts(2)))
+                If isList Then prefs.Root.Element(parts(0)).Element(parts(1)).Add(XElement.Parse("<l>" & parts(2) & "</l>").Elements())
             Next
             prefs.Save(Path.Combine(Folder, "AdvProp.xml"))
         End If
@@ -90,9 +96,35 @@ Friend Class ToolSession
             If textField IsNot Nothing Then
                 Messages.Add(CStr(textField.GetValue(form)))
                 form.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = Answer).PerformClick()
+                Return
             End If
         Next
+        Dim dialog As Form = Windows.Forms.Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Name = "PropDialog" AndAlso f.Visible)
+        If dialog Is Nothing OrElse stepRunning Then Return
+        stepRunning = True
+        Dim userStep As Action(Of Form) = If(DialogSteps.Count > 0, DialogSteps.Dequeue(), Sub(d) Click(d, "BtnCancel"))
+        ' Outside the tick, so that the timer answers the message boxes the step brings up.
+        dialog.BeginInvoke(Sub()
+                               Try
+                                   userStep(dialog)
+                               Catch ex As Exception
+                                   Messages.Add(ex.ToString())
+                                   dialog.Close()
+                               Finally
+                                   stepRunning = False
+                               End Try
+                           End Sub)
     End Sub
+
+    Public Shared Sub Click(dialog As Form, button As String)
+        CType(dialog.Controls.Find(button, True)(0), Button).PerformClick()
+    End Sub
+
+    ''' <summary>The dialog's input controls, one a field.</summary>
+    Public Shared Function Fields(dialog As Form) As Control()
+        Dim table As TableLayoutPanel = CType(dialog.Controls.Find("InnerTableLayout", True)(0), TableLayoutPanel)
+        Return Enumerable.Range(0, table.RowCount - 1).Select(Function(row) table.GetControlFromPosition(1, row)).ToArray()
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Tool IsNot Nothing Then Tool.TerminateTool()
