@@ -142,13 +142,11 @@ Module SplitValueProperties
 							Case ToolOptionsValues.VelocityUnits.mm_s
 								.Factor = 1000
 							Case ToolOptionsValues.VelocityUnits.mm_min
-								' 1000 / 60 is about 16.6667. A value of 3 becomes 50 before
-								' rounding.
-								.Factor = 1000 / 60
+								.Factor = 60000
 							Case ToolOptionsValues.VelocityUnits.m_s
 								.Factor = 1
 							Case ToolOptionsValues.VelocityUnits.m_min
-								.Factor = 1 / 60
+								.Factor = 60
 						End Select
 					End With
 				Else

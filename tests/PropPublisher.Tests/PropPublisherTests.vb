@@ -37,6 +37,17 @@ Public Class PropPublisherTests
     End Sub
 
     <Fact>
+    Public Sub WithoutGlobalPreferencesAPartIsStillSaved()
+        Assert.False(session.Initialize(Nothing))
+        ' As at the tool's first start in a Solid Edge session: no configuration left from an earlier start.
+        session.Tool.GetType().Assembly.GetType(session.Tool.GetType().Namespace & ".Tool_Commons").GetField("_ProgOptions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim part As Object = session.Open("block.par")
+        part.Properties.Item("Custom").Add("Checked", "yes")
+        session.Run(Sub() part.Save())
+        Assert.Contains("Checked", IO.File.ReadAllText(IO.Path.Combine(session.Folder, "block.par")))
+    End Sub
+
+    <Fact>
     Public Sub SavingAPartPublishesMassVolumeAndSurfaceUntilTheGeometryChanges()
         session.Initialize("ToolGlobalPropertiesMain/EnableSheetMetal=false")
         Dim part As Object = Save("block.par")
@@ -111,10 +122,12 @@ Public Class PropPublisherTests
     <Fact>
     Public Sub ConfiguredUnitsConvertTheValuesRoundedToSixDecimals()
         session.Initialize("ToolGlobalPropertiesMain/MassUnit=g", "ToolGlobalPropertiesMain/VolumeUnit=mm^3", "ToolGlobalPropertiesMain/SurfaceUnit=cm^2",
-                           "ToolGlobalPropertiesMain/LengthUnit=m", "ToolGlobalPropertiesModel/ThicknessUnit=cm")
+                           "ToolGlobalPropertiesMain/LengthUnit=m", "ToolGlobalPropertiesModel/ThicknessUnit=cm", "ToolGlobalPropertiesMain/VelocityUnit=m/min")
         Dim sheet As Object = Save("sheet.psm")
         Assert.Equal({"154.501188", "g", "19681.68", "mm^3", "208.198", "cm^2", "0.2", "cm", "0.569032", "m"},
                      Props(sheet, "MassNumber", "MassUnit", "VolumeNumber", "VolumeUnit", "SurfaceNumber", "SurfaceUnit", "ThicknessNumber", "ThicknessUnit", "CutLengthNumber", "CutLengthUnit"))
+        ' The cut velocity in m/s times 60.
+        Assert.Equal({"0.696", "m/min"}, Props(sheet, "CutVelocityNumber", "CutVelocityUnit"))
     End Sub
 
     <Fact>
@@ -193,6 +206,23 @@ Public Class PropPublisherTests
         Assert.Empty(session.DialogSteps)
         Assert.Equal({"Bracket", Environment.UserName, "P-9", "P-9-Bracket", "Aluminum"},
                      {Summary(part, "Title"), Summary(part, "Author"), ToolSession.Prop(part, "Project"), ToolSession.Prop(part, "DrawingNumber"), Material(part)})
+    End Sub
+
+    <Fact>
+    Public Sub TheHeadersOfTheRecentAndFavoriteMaterialsCannotBePicked()
+        Initialize("Dialog", "ToolGlobalPropertiesExtended/ShowFavoriteMaterials=true")
+        Dim part As Object = session.Open("block.par")
+        Dim rejected As New List(Of String)
+        session.DialogSteps.Enqueue(Sub(d)
+                                        Dim materials As ComboBox = CType(ToolSession.Fields(d)(3), ComboBox)
+                                        For i As Integer = 0 To materials.Items.Count - 1
+                                            materials.SelectedIndex = i
+                                            If materials.SelectedIndex = -1 Then rejected.Add(CStr(materials.Items(i)))
+                                        Next
+                                        ToolSession.Click(d, "BtnCancel")
+                                    End Sub)
+        session.Run(Sub() part.Save())
+        Assert.Equal({"-- Recently used materials --", "-- Favorite materials --"}, rejected)
     End Sub
 
     <Fact>
