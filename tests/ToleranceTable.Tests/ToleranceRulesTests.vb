@@ -19,14 +19,14 @@ Public Class ToleranceRulesTests
             SecurityElement.Escape("<TolTableProperties1><FilePrefsVersion>1</FilePrefsVersion>" & settings & "</TolTableProperties1>") & """ /></AttributeSet>"
     End Function
 
-    ''' <summary>Lower left and upper right corner (key points 0 and 4) of each table text box.</summary>
-    Private Function TableBoxes() As List(Of (X1 As Double, Y1 As Double, X2 As Double, Y2 As Double))
-        Dim boxes As New List(Of (X1 As Double, Y1 As Double, X2 As Double, Y2 As Double))
+    ''' <summary>Text, lower left and upper right corner (key points 0 and 4) of each table text box.</summary>
+    Private Function TableBoxes() As List(Of (Text As String, X1 As Double, Y1 As Double, X2 As Double, Y2 As Double))
+        Dim boxes As New List(Of (Text As String, X1 As Double, Y1 As Double, X2 As Double, Y2 As Double))
         For Each t In session.Document.ActiveSheet.Groups.Item(1).TextBoxes
             Dim x1, y1, x2, y2, z As Double, kind As SolidEdgeFramework_VALRETIA.KeyPointType, handle As Integer
             t.GetKeyPoint(0, x1, y1, z, kind, handle)
             t.GetKeyPoint(4, x2, y2, z, kind, handle)
-            boxes.Add((x1, y1, x2, y2))
+            boxes.Add((CStr(t.Text), x1, y1, x2, y2))
         Next
         Return boxes
     End Function
@@ -66,6 +66,16 @@ Public Class ToleranceRulesTests
         Assert.Contains("Z1 (20.00): Upper and lower tolerance are zero", message)
         Assert.Contains("C1 (20.00 Q9): Undefined tolerances", message)
         Assert.Equal(6, session.TableTexts().Count)
+    End Sub
+
+    <Fact>
+    Public Sub EachShownColumnHasItsHeaderAboveIt()
+        session.Initialize()
+        session.OpenDraft(TwoDimensions & StoredSettings("<TabellenForm>TolerancesLimits</TabellenForm>"))
+        session.RunCommand(0)
+        Dim limits = TableBoxes().Single(Function(b) b.Text = "12.600" & vbLf & "12.450")
+        Dim header = TableBoxes().Single(Function(b) b.X1 = limits.X1 AndAlso b.Y1 > limits.Y1 AndAlso Not b.Text.Contains(vbLf))
+        Assert.Equal("Grenzmaße", header.Text)
     End Sub
 
 End Class
