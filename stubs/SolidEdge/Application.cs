@@ -58,18 +58,42 @@ namespace SolidEdgeFramework_VALRETIA
         public event ISEApplicationEvents_DocumentEventHandler AfterActiveDocumentChange;
         public event ISEApplicationEvents_BeforeDocumentPrintEventHandler BeforeDocumentPrint;
 
-        internal void OnBeforeCommandRun(int id) => BeforeCommandRun?.Invoke(id);
-        internal void OnAfterCommandRun(int id) => AfterCommandRun?.Invoke(id);
-        internal void OnBeforeDocumentSave(object d) => BeforeDocumentSave?.Invoke(d);
-        internal void OnAfterDocumentSave(object d) => AfterDocumentSave?.Invoke(d);
-        internal void OnAfterNewDocumentOpen(object d) => AfterNewDocumentOpen?.Invoke(d);
-        internal void OnAfterDocumentOpen(object d) => AfterDocumentOpen?.Invoke(d);
-        internal void OnBeforeDocumentClose(object d) => BeforeDocumentClose?.Invoke(d);
-        internal void OnAfterActiveDocumentChange(object d) => AfterActiveDocumentChange?.Invoke(d);
+        internal void OnBeforeCommandRun(int id) => Raise(BeforeCommandRun, id);
+        internal void OnAfterCommandRun(int id) => Raise(AfterCommandRun, id);
+        internal void OnBeforeDocumentSave(object d) => Raise(BeforeDocumentSave, d);
+        internal void OnAfterDocumentSave(object d) => Raise(AfterDocumentSave, d);
+        internal void OnAfterNewDocumentOpen(object d) => Raise(AfterNewDocumentOpen, d);
+        internal void OnAfterDocumentOpen(object d) => Raise(AfterDocumentOpen, d);
+        internal void OnBeforeDocumentClose(object d) => Raise(BeforeDocumentClose, d);
+        internal void OnAfterActiveDocumentChange(object d) => Raise(AfterActiveDocumentChange, d);
 
         internal void OnBeforeDocumentPrint(object d, int hDC, ref double modelToDC, ref int rect)
         {
-            BeforeDocumentPrint?.Invoke(d, hDC, ref modelToDC, ref rect);
+            object[] args = { d, hDC, modelToDC, rect };
+            Raise(BeforeDocumentPrint, args);
+            modelToDC = (double)args[2];
+            rect = (int)args[3];
+        }
+
+        /// <summary>
+        /// Calls each add-in's handler on its own, as Solid Edge calls its add-ins' event sinks through COM: a sink that
+        /// fails returns an error code, written here to standard error in one line, and the event goes on.
+        /// </summary>
+        private static void Raise(Delegate handlers, params object[] args)
+        {
+            if (handlers == null) return;
+            foreach (Delegate handler in handlers.GetInvocationList())
+            {
+                try
+                {
+                    handler.DynamicInvoke(args);
+                }
+                catch (System.Reflection.TargetInvocationException e)
+                {
+                    Console.Error.WriteLine("Event sink {0}.{1} failed: {2}: {3}", handler.Method.DeclaringType, handler.Method.Name,
+                                            e.InnerException.GetType().Name, e.InnerException.Message.Replace(Environment.NewLine, " "));
+                }
+            }
         }
     }
 
@@ -132,7 +156,8 @@ namespace SolidEdgeFramework_VALRETIA
             }
         }
 
-        public Command CreateCommand(int CommandType) => new Command();
+        /// <summary>CommandType 1 (seTerminateAfterActivation): the command terminates right after its Activate.</summary>
+        public Command CreateCommand(int CommandType) => new Command(CommandType == 1);
 
         /// <summary>Runs a host command between BeforeCommandRun and AfterCommandRun; 57083 saves the active document.</summary>
         public void StartCommand(int CommandID)
@@ -229,10 +254,14 @@ namespace SolidEdgeFramework_VALRETIA
     /// <summary>A tool's command: Start raises Activate, setting Done raises Terminate.</summary>
     public class Command
     {
+        private readonly bool _terminateAfterActivation;
         private bool _done;
         private bool _running;
 
-        internal Command() { }
+        internal Command(bool terminateAfterActivation)
+        {
+            _terminateAfterActivation = terminateAfterActivation;
+        }
 
         public Mouse Mouse { get; } = new Mouse();
 
@@ -248,6 +277,7 @@ namespace SolidEdgeFramework_VALRETIA
         {
             _running = true;
             Activate?.Invoke();
+            if (_terminateAfterActivation) Done = true;
         }
 
         public bool Done

@@ -70,6 +70,18 @@ Public Class ToleranceTableTests
     End Sub
 
     <Fact>
+    Public Sub AnInchDraftKeepsItsUnitAfterTheCommandsAndItsTableIsRedrawnOnSaving()
+        session.Initialize()
+        session.OpenDraft(ThreeDimensions, units:=18)
+        session.RunCommand(0)
+        Assert.Equal(6, session.TableTexts().Count)
+        session.Document.ActiveSheet.Dimensions.Item(1).PrimaryUpperTolerance = "+0.2"
+        session.RunSolidEdgeCommand(57083)
+        Assert.Contains("+0.200" & vbLf & "-0.050", session.TableTexts())
+        Assert.Contains("Units=""18""", File.ReadAllText(session.Document.FullName))
+    End Sub
+
+    <Fact>
     Public Sub InvalidDimensionIsReportedAndLeftOut()
         session.Initialize()
         session.OpenDraft(ThreeDimensions & ToolSession.Dimension("D4", 0.03, "igTolerance", "PrimaryUpperTolerance=""-0.1"" PrimaryLowerTolerance=""+0.05"""))

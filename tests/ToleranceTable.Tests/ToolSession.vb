@@ -43,10 +43,10 @@ Friend Class ToolSession
         Return Answering(Function() Tool.InitializeToolEx("en-US", Application, GlobalPath))
     End Function
 
-    ''' <summary>Opens a copy of a draft file holding the given sheet content.</summary>
-    Public Sub OpenDraft(sheetContent As String)
+    ''' <summary>Opens a copy of a draft file holding the given sheet content, its distance unit in mm (17) unless given.</summary>
+    Public Sub OpenDraft(sheetContent As String, Optional units As Integer = 17)
         Dim file As String = Path.Combine(Folder, "test.dft")
-        IO.File.WriteAllText(file, "<Document Type=""Draft"" ActiveSheet=""Sheet1""><Unit Type=""1"" Units=""17"" />" &
+        IO.File.WriteAllText(file, "<Document Type=""Draft"" ActiveSheet=""Sheet1""><Unit Type=""1"" Units=""" & units & """ />" &
             "<DimStyle Name=""ISO"" PrimaryUnits=""igDimLinHundredthsMil"" PrimaryLinearToleranceUnits=""igDimLinHundredthsMil"" />" &
             "<Sheet Name=""Sheet1"" Section=""Working"" SheetWidth=""0.42"" SheetHeight=""0.297"">" & sheetContent & "</Sheet></Document>")
         Document = CType(Application.Documents.Open(file), DraftDocument)
