@@ -77,7 +77,7 @@ Friend Module ToolBase
         TCInfos(ECommandId.TableProperties).RunAndTerminate = False
         TCInfos(ECommandId.TableProperties).DoDialog = True
         TCInfos(ECommandId.TableProperties).DoMouseEvents = False
-        TCInfos(ECommandId.TableProperties).DialogType = GetType(ToolCommands).Assembly.GetType(GetType(ToolCommands).Namespace & ".FrmMain") ' by name: a runtime without WPF cannot lay out the dialog class
+        TCInfos(ECommandId.TableProperties).DialogType = GetType(FrmMain)
 
         TCInfos(ECommandId.EraseTable).ToolSteps = New Command2Steps
         TCInfos(ECommandId.EraseTable).RunAndTerminate = True

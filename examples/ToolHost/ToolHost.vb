@@ -77,11 +77,11 @@ Module ToolHost
         Next
     End Sub
 
-    ''' <summary>The class of the DLL that implements the interface; types that cannot load here (WPF) are skipped.</summary>
+    ''' <summary>The public class of the DLL that implements the interface; types that cannot load here (WPF) are skipped.</summary>
     Private Function FindClass(asm As Assembly, implemented As Type) As Type
         Dim types As Type()
         Try
-            types = asm.GetTypes()
+            types = asm.GetExportedTypes()
         Catch ex As ReflectionTypeLoadException
             types = ex.Types
         End Try
