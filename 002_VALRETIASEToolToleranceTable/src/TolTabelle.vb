@@ -91,6 +91,7 @@ Module TolTabelle
                 PasTab_Zeichnen(tabProperties, Nothing)
             End If
         End If
+        ReleaseObjects()
     End Sub
 
     Public Sub Delete_PasTab(TCmd As CommandHandler)

@@ -79,6 +79,7 @@ Public Class ToleranceTableTests
         session.RunSolidEdgeCommand(57083)
         Assert.Contains("+0.200" & vbLf & "-0.050", session.TableTexts())
         Assert.Contains("Units=""18""", File.ReadAllText(session.Document.FullName))
+        Assert.Equal(18, CInt(session.Document.UnitsOfMeasure.Item(1).Units))
     End Sub
 
     <Fact>
