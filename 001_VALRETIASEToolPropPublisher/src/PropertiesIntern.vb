@@ -585,7 +585,7 @@ Friend Class PropertyInternEnumerator
         Get
             Try
                 Return Me._PropertiesList.Values(position)
-            Catch ex As IndexOutOfRangeException
+            Catch ex As ArgumentOutOfRangeException
                 Throw New InvalidOperationException()
             End Try
         End Get

@@ -162,8 +162,8 @@ Friend Module SE_AskProperties
    ''' </summary>
    Public Sub GetCustomValues(CustomerName As String)
       Dim Index As Integer
-      Dim PosFilename As Integer
-      Dim PosPositionNo As Integer
+      Dim PosFilename As Integer = -1
+      Dim PosPositionNo As Integer = -1
       Dim Filename As String
       Dim firstPoint As Integer
       Dim secondPoint As Integer
@@ -173,7 +173,7 @@ Friend Module SE_AskProperties
          Exit Sub
       End If
 
-      ' The last field with each name wins. An index stays 0 if that name is not configured.
+      ' The last field with each name wins. An index stays -1 if that name is not configured.
       For Index = 0 To PropFields.Count - 1
          With PropFields.Item(Index)
             If CustomerName = "BRADAVEL" Then
@@ -184,6 +184,8 @@ Friend Module SE_AskProperties
       Next Index
 
       If CustomerName = "BRADAVEL" Then
+         ' Without both fields there is nothing to derive the position number from or to write it to
+         If PosFilename < 0 Or PosPositionNo < 0 Then Exit Sub
          ' If it should be in a drawing but it is no drawing, we do nothing
          If (DialogData.bIsDraft And PropFields.Item(PosPositionNo).NoDft) Or (DialogData.bIsASM And PropFields.Item(PosPositionNo).NoAsm) Then
             Exit Sub
@@ -393,6 +395,7 @@ Friend Module SE_AskProperties
                MatTable.ApplyMaterial(oDocument, sNewMaterial)
             End If
          Catch ex As Exception
+            g_Logging.WriteLog("AskP", 1, "Error applying material " & sNewMaterial & ": " & ex.Message)
          End Try
       End If
       ReleaseCOM(MatTable)
@@ -553,7 +556,7 @@ Friend Module SE_AskProperties
          Return MList
       Catch ex As Exception
          g_Logging.WriteLog("AskP", 4, "Error reading favorite materials: " & ex.Message)
-         Return Nothing
+         Return MList
       End Try
    End Function
 

@@ -602,7 +602,7 @@ Module SE_Asm
                                                     If _DisplayErrors > 0 Or (_DisplayErrors = ToolOptionsValues.AsmSumErrorMode.OnlyFirstError And Not bErrorSurface) Then
                                                         If (VariableError = VariableReturnStatus.NotFound) Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: no Variable (GetVariableValue)")
-                                                            MsgBox(VALRETIATool.MyNls.GetNLString("Messages.ErrVariable", lLocaleID, _SurfacePublish.VariableRealName, oDocument.Name) & IIf(_DisplayErrors = ToolOptionsValues.AsmSumErrorMode.OnlyFirstError, "", vbCrLf & VALRETIATool.MyNls.GetNLString("Messages.MsgNoMoreErrors", lLocaleID)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
+                                                            MsgBox(VALRETIATool.MyNls.GetNLString("Messages.ErrVariable", lLocaleID, _SurfacePublish.VariableRealName, oDocument.Name) & IIf(_DisplayErrors > 0, "", vbCrLf & VALRETIATool.MyNls.GetNLString("Messages.MsgNoMoreErrors", lLocaleID)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
                                                         ElseIf (VariableError = VariableReturnStatus.InvalidValue) Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: wrong Value (GetVariableValue)")
                                                             MsgBox(sSurfaceComment & VALRETIATool.MyNls.GetNLString("Messages.ErrVariableValue", lLocaleID, _SurfacePublish.VariableRealName, d.ToString, oDocument.Name) & IIf(_DisplayErrors > 0, "", vbCrLf & VALRETIATool.MyNls.GetNLString("Messages.MsgNoMoreErrors", lLocaleID)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)
@@ -873,9 +873,9 @@ Module SE_Asm
                     oOccsNext = oOccDoc.Occurrences
                     ' Children are updated before the sub-assembly itself, so its own properties
                     ' are recomputed after its contents.
-                    ProcessAsmOccurrences = ProcessAsmOccurrences(oOccsNext, Level + 1, ForceRecalculation, AsmNodesOnly, VisitEachNode)
+                    ProcessAsmOccurrences = ProcessAsmOccurrences(oOccsNext, Level + 1, ForceRecalculation, AsmNodesOnly, VisitEachNode) And ProcessAsmOccurrences
                     g_Logging.WriteLog(3, "back from: " & oOccFound.Name & " (" & oOccFound.Index & ") level " & Level.ToString)
-                    ProcessAsmOccurrences = ProcessAsmOccurrence(oOccItem, ForceRecalculation)
+                    ProcessAsmOccurrences = ProcessAsmOccurrence(oOccItem, ForceRecalculation) And ProcessAsmOccurrences
 
                     ReleaseCOM(oOccsNext)
                     oOccsNext = Nothing
@@ -916,7 +916,7 @@ Module SE_Asm
                     If bVisitThisNode Then
                         iPartCount = iPartCount + 1
                         g_Logging.WriteLog(2, "Process " & oOccFound.Name)
-                        ProcessAsmOccurrences = ProcessParOccurrence(oOccItem, ForceRecalculation)
+                        ProcessAsmOccurrences = ProcessParOccurrence(oOccItem, ForceRecalculation) And ProcessAsmOccurrences
                     End If
                 End If
                 oOccFound = Nothing
@@ -933,7 +933,8 @@ Module SE_Asm
     ''' <summary>
     ''' Makes the part writable only when forced or when its geometry changed. Parts matching the
     ''' skip property are never made writable. SetPropertiesAndVariablesDoc runs in Finally, so
-    ''' skipped, current and failed parts all get their properties set, and its result is returned.
+    ''' skipped, current and failed parts all get their properties set, and its result is returned;
+    ''' a part whose document cannot be fetched returns False.
     ''' </summary>
     Private Function ProcessParOccurrence(ByRef oOcc As Occurrence, ByVal ForceRecalculation As Boolean) As Boolean
         '--- process all parts ------------------------------------------------
@@ -965,12 +966,14 @@ Module SE_Asm
                             End If
                         End If
                     Catch ex As Exception
-                        g_Logging.WriteLog(2, oDoc.Name & " kein Schreibzugriff" & "(ERR: " & Err.Number & ")")
+                        ' Without its document (it could not be fetched) the occurrence stands for it.
+                        Dim sDocName As String = If(oDoc Is Nothing, oOccurrence.Name, oDoc.Name)
+                        g_Logging.WriteLog(2, sDocName & " kein Schreibzugriff" & "(ERR: " & Err.Number & ")")
                         ' The error text is keyed by document name for the summary dialog shown at
                         ' the end of the run.
-                        _ColErrorFiles.Add(oDoc.Name & " " & VALRETIATool.MyNls.GetNLString("Messages.ErrNoWriteAccess", lLoc), oDoc.Name)
+                        _ColErrorFiles.Add(sDocName & " " & VALRETIATool.MyNls.GetNLString("Messages.ErrNoWriteAccess", lLoc), sDocName)
                     Finally
-                        ProcessParOccurrence = SetPropertiesAndVariablesDoc(oDoc, True)
+                        ProcessParOccurrence = oDoc IsNot Nothing AndAlso SetPropertiesAndVariablesDoc(oDoc, True)
                     End Try
                     ReleaseCOM(oDoc)
                     oDoc = Nothing
@@ -1007,8 +1010,9 @@ Module SE_Asm
                             oOcc.MakeWritable()
                         End If
                     Catch ex As Exception
-                        g_Logging.WriteLog(1, oDoc.Name & " kein Schreibzugriff" & "(ERR: " & Err.Number & ")")
-                        _ColErrorFiles.Add(oDoc.Name & " " & VALRETIATool.MyNls.GetNLString("Messages.ErrNoWriteAccess", lLoc), oDoc.Name)
+                        Dim sDocName As String = If(oDoc Is Nothing, oOccurrence.Name, oDoc.Name)
+                        g_Logging.WriteLog(1, sDocName & " kein Schreibzugriff" & "(ERR: " & Err.Number & ")")
+                        _ColErrorFiles.Add(sDocName & " " & VALRETIATool.MyNls.GetNLString("Messages.ErrNoWriteAccess", lLoc), sDocName)
 
                     Finally
                         If bIsWritable Then ProcessAsmOccurrence = SetPropertiesAndVariablesDoc(oDoc, True)

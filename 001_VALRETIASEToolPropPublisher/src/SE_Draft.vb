@@ -101,7 +101,10 @@ Module SE_Draft
                 oSheetSection = oSheet.Section
                 ' This counts the sheets in the section of the active sheet, not in the whole
                 ' document.
-                SEProperties.SetDocCustomProperty(oDoc, _SheetCountPropertyName, oSheetSection.Sheets.Count)
+                Dim oSectionSheets As Object = oSheetSection.Sheets
+                SEProperties.SetDocCustomProperty(oDoc, _SheetCountPropertyName, oSectionSheets.Count)
+                ToolBase.ReleaseCOM(oSectionSheets)
+                ToolBase.ReleaseCOM(oSheetSection)
             End If
 
             'Viewscale, Scalelist
@@ -140,8 +143,8 @@ Module SE_Draft
                 End If
                 g_Logging.WriteLog("DFT ", 4, "Act. sheet: " & oSheet.Name & "-> Scale: " & MainViewScaleFormatted)
                 g_Logging.WriteLog("DFT ", 4, "Scale List: " & ScaleListFormatted)
-                ToolBase.ReleaseCOM(oSheet)
             End If
+            ToolBase.ReleaseCOM(oSheet)
         End If
         g_Logging.UnindentLog()
     End Sub
@@ -180,6 +183,8 @@ Module SE_Draft
                             result = sc
                         End If
                     End If
+                    ToolBase.ReleaseCOM(oDrawingView)
+                    oDrawingView = Nothing
                 Next
             Catch ex As Exception
             End Try

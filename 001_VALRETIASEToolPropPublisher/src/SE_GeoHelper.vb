@@ -50,6 +50,8 @@ Module SE_GeoHelper
                 Face.GetPointAtParam(1, par_uv, PointVec)
                 If Math.Abs(CType(PointVec, System.Double())(2)) < 0.00000001 Then
                     FaceList.Add(Face)
+                Else
+                    ToolBase.ReleaseCOM(Face)
                 End If
             Else
                 ToolBase.ReleaseCOM(Face)

@@ -179,7 +179,6 @@ Module SE_SheetMetal
                         g_Logging.WriteLog("PAR ", 0, "More than one Sheet Model, no flat calculation: " & oDoc.Name)
                         MsgBox(MyNls.GetNLString("Messages.MsgPSMMultiBody", iMsg) & ControlChars.NewLine & oDoc.Name, MsgBoxStyle.Question Or MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical, _LocalToolName)
                     End If
-                    g_Logging.UnindentLog()
                     bModelChanged = False
                 End If
             Else
@@ -195,7 +194,6 @@ Module SE_SheetMetal
                     bModelChanged = True
                 Else
                     g_Logging.WriteLog("PAR ", 2, "Design Model not active, no flat calculation: " & oDoc.Name)
-                    g_Logging.UnindentLog()
                     bModelChanged = False
                 End If
             End If
@@ -236,7 +234,7 @@ Module SE_SheetMetal
                     ' This is the data comes from Root Part
                     ' variable must be published by the user
                     ' ----------------------------------------------
-                    If _ThicknessPublish.PropertyEnabled And SEVariables.bTestVariableExists(oDoc, "MaterialThickness") Then
+                    If _ThicknessPublish.VariableEnabled And SEVariables.bTestVariableExists(oDoc, "MaterialThickness") Then
                         bVarChanged = True
                         g_Logging.WriteLog(4, String.Format("Variable: {0}: {1}={2}  ", oDoc.Name, _ThicknessPublish.VariableName, dThickness.ToString))
                     End If

@@ -152,7 +152,7 @@ Friend Module SE_Teamcenter
                result = _RevisionReleaseStatus.Item(0)
                If (_RevisionReleaseStatus.Count > 1) Then
                   For I As Integer = 1 To _RevisionReleaseStatus.Count - 1
-                     result = ";" & _RevisionReleaseStatus.Item(I)
+                     result &= ";" & _RevisionReleaseStatus.Item(I)
                   Next
                End If
             End If

@@ -29,8 +29,8 @@ Public Class SplitElement
 
     Public Sub New(ByVal PropertyValueName As String, ByVal PropertyUnitName As String)
         Me.New()
-        _PValName = PropertyValueName
-        _PUOMName = PropertyUnitName
+        PropValName = PropertyValueName
+        PropUOMName = PropertyUnitName
 
         Validate()
     End Sub
