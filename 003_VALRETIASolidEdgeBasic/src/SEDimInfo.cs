@@ -134,7 +134,7 @@ namespace VALRETIA.SolidEdge.Basic
       }
       catch
       {
-
+        _DimError = true;
       }
     }
 

@@ -128,7 +128,11 @@ namespace VALRETIA.SolidEdge.Basic
                     {
                         GetTolerances(SEDim, ClassReadMode);
                     }
-                    catch { }
+                    catch
+                    {
+                        _TolError = "Tolerance parse failed";
+                        _UTolErrorFound = true; _LTolErrorFound = true;
+                    }
                 }
             }
         }
@@ -147,7 +151,11 @@ namespace VALRETIA.SolidEdge.Basic
                     {
                         GetTolerances(SEDim, ToleranceClassReadMode.ReadTolOrHole);
                     }
-                    catch { }
+                    catch
+                    {
+                        _TolError = "Tolerance parse failed";
+                        _UTolErrorFound = true; _LTolErrorFound = true;
+                    }
                 }
             }
         }
@@ -364,7 +372,8 @@ namespace VALRETIA.SolidEdge.Basic
             _LTolErrorFound = false;
             _TolError = "";
             _HasClass = SEDim.UseStandardLimitAndFitTolerance &&
-                        ( SEDim.DisplayType == DDTClassfit || SEDim.DisplayType == DDTClassAndTolerance || SEDim.DisplayType == DDTClassAndLimits );
+                        ( SEDim.DisplayType == DDTClassfit || SEDim.DisplayType == DDTClassAndTolerance || SEDim.DisplayType == DDTClassAndLimits
+                        || SEDim.DisplayType == DDTHoleShaft || SEDim.DisplayType == DDTHoleShaftAndToleraces || SEDim.DisplayType == DDTHoleShaftTolerancesOnly );
             _HasClass = _HasClass ||
                         (!SEDim.UseStandardLimitAndFitTolerance && SEDim.DisplayType == DDTClassfit); // userdefined class cannot be "parsed"
             _HasHoleShaftClass = (SEDim.DisplayType == DDTHoleShaft)
@@ -612,16 +621,16 @@ namespace VALRETIA.SolidEdge.Basic
             if(IsUnitTolerance)
             {
                 if (UpperTolText.EndsWith(" mm"))
-                    UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+                    UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
                 if (LowerTolText.EndsWith(" mm"))
-                    LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+                    LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
             }
             else
             {
                 if (UpperTolText.EndsWith(" mm"))
-                    UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+                    UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
                 if (LowerTolText.EndsWith(" mm"))
-                    LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+                    LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
             }
             if (UpperTolText.EndsWith("°"))
                 UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 1);

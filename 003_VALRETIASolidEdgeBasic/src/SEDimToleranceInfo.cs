@@ -97,6 +97,9 @@ namespace VALRETIA.SolidEdge.Basic
 					}
 					catch
 					{
+						_TolError = "Tolerance parse failed";
+						_UTolErrorFound = true;
+						_LTolErrorFound = true;
 					}
 				}
 			}
@@ -117,6 +120,9 @@ namespace VALRETIA.SolidEdge.Basic
 					}
 					catch
 					{
+						_TolError = "Tolerance parse failed";
+						_UTolErrorFound = true;
+						_LTolErrorFound = true;
 					}
 				}
 			}
@@ -350,8 +356,8 @@ namespace VALRETIA.SolidEdge.Basic
 					UnitName = "cm";
 					return 100;
 				case DimLinearUnitConstants.igDimLinMm:
-					UnitName = "m";
-					return 1;
+					UnitName = "mm";
+					return 1000;
 				case DimLinearUnitConstants.igDimLinMmFractionalInch:
 					UnitName = "ft";
 					return 3.2808399;
@@ -676,16 +682,16 @@ namespace VALRETIA.SolidEdge.Basic
 			if (IsUnitTolerance)
 			{
 				if (UpperTolText.EndsWith(" mm"))
-					UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+					UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
 				if (LowerTolText.EndsWith(" mm"))
-					LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+					LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
 			}
 			else
 			{
 				if (UpperTolText.EndsWith(" mm"))
-					UpperTolText = "?" + UpperTolText.Substring(0, UpperTolText.Length - 3);
+					UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 3);
 				if (LowerTolText.EndsWith(" mm"))
-					LowerTolText = "?" + LowerTolText.Substring(0, LowerTolText.Length - 3);
+					LowerTolText = LowerTolText.Substring(0, LowerTolText.Length - 3);
 			}
 			if (UpperTolText.EndsWith("°"))
 				UpperTolText = UpperTolText.Substring(0, UpperTolText.Length - 1);

@@ -55,13 +55,18 @@ namespace VALRETIA.SolidEdge.Basic
       {
         threads = new List<string>();
 
-        while (_csv.ReadNextRecord())
+        try
         {
-          if (DiameterMatch(Diameter, _csv[0])) threads.Add(_csv[3]);
+          while (_csv.ReadNextRecord())
+          {
+            if (DiameterMatch(Diameter, _csv[0])) threads.Add(_csv[3]);
+          }
         }
-
-        _csv.Dispose();
-        _csv = null;
+        finally
+        {
+          _csv.Dispose();
+          _csv = null;
+        }
 
         return threads;
       }
@@ -105,19 +110,24 @@ namespace VALRETIA.SolidEdge.Basic
       {
         threadClasses = new List<string>();
 
-        while (_csv.ReadNextRecord())
+        try
         {
-          if (DiameterMatch(Diameter, _csv[0]))
+          while (_csv.ReadNextRecord())
           {
-            if (threadClasses.IndexOf(_csv[4]) < 0)
+            if (DiameterMatch(Diameter, _csv[0]))
             {
-              threadClasses.Add(_csv[4]);
+              if (threadClasses.IndexOf(_csv[4]) < 0)
+              {
+                threadClasses.Add(_csv[4]);
+              }
             }
           }
         }
-
-        _csv.Dispose();
-        _csv = null;
+        finally
+        {
+          _csv.Dispose();
+          _csv = null;
+        }
 
         return threadClasses;
       }

@@ -2,7 +2,7 @@
 // A dimension holds what a document gives it (value in metres or radians, display type, style,
 // tolerances, fit classes) and computes the texts it displays from them.
 // What each unit constant stands for is taken from its callers (003 SEDimToleranceInfo reads
-// igDimLinHundredthsMil as mm, igDimLinMm as m, igDimLinMil as cm, ...), not from its name.
+// igDimLinHundredthsMil and igDimLinMm as mm, igDimLinMil as cm, ...), not from its name.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -65,7 +65,7 @@ namespace SolidEdgeFrameworkSupport_VALRETIA
             {
                 case DimLinearUnitConstants.igDimLinInch: return 1 / 0.0254;
                 case DimLinearUnitConstants.igDimLinMil: return 100;
-                case DimLinearUnitConstants.igDimLinMm: return 1;
+                case DimLinearUnitConstants.igDimLinMm: return 1000;
                 case DimLinearUnitConstants.igDimLinMmFractionalInch:
                 case DimLinearUnitConstants.igDimLinUserDefined: return 3.2808399;
                 default: return 1000;

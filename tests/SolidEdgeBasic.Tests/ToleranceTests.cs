@@ -61,6 +61,8 @@ namespace SolidEdgeBasic.Tests
             var shaft = new SEDimToleranceInfo(Fit(25, "H7", "g6"), true, Mode.HoleShaft);
             Assert.Equal(("H7", "+0.021", " 0"), (hole.Class, hole.UpperTolString, hole.LowerTolString));
             Assert.Equal(("g6", "-0.007", "-0.020"), (shaft.Class, shaft.UpperTolString, shaft.LowerTolString));
+            var other = new SEDimTolInfo(Fit(25, "H7", "g6"), true, SEDimTolInfo.ToleranceClassReadMode.ReadShaft);
+            Assert.Equal(("g6", "-0.007", "-0.020"), (other.Class, other.UpperTolString, other.LowerTolString));
         }
 
         [Fact]
@@ -73,6 +75,20 @@ namespace SolidEdgeBasic.Tests
             SEDimToleranceInfo.SEClassesFile = Path.Combine(Dir, "NoSuchFile.txt");
             var noTable = new SEDimToleranceInfo(Fit(25, "H7"), true);
             Assert.Equal((true, "Class file not found", "E"), (noTable.TolError, noTable.TolErrorMessage, noTable.LowerTolString));
+        }
+
+        [Fact]
+        public void UnitTolerancesWithMillimetreSuffix()
+        {
+            SEDimToleranceInfo.ProcessUnitTolerances = SEDimTolInfo.ProcessUnitTolerances = true;
+            Dimension d = Tol(0.0125, "+0.1 mm", "-0.05 mm");
+            d.DisplayType = DimDispTypeConstants.igUnitTolerance;
+            var t = new SEDimToleranceInfo(d, true);
+            var o = new SEDimTolInfo(d, true);
+            Assert.Equal((false, "+0.100", "-0.050", "12.600", "12.450"),
+                         (t.TolError, t.UpperTolString, t.LowerTolString, t.UpperLimitString, t.LowerLimitString));
+            Assert.Equal((false, "+0.100", "-0.050", "12.600", "12.450"),
+                         (o.TolError, o.UpperTolString, o.LowerTolString, o.UpperLimitString, o.LowerLimitString));
         }
 
         [Theory]
@@ -96,6 +112,7 @@ namespace SolidEdgeBasic.Tests
         }
 
         [Theory]
+        [InlineData(DimLinearUnitConstants.igDimLinMm, DimTypeConstants.igDimTypeLinear, 0.001, "1.00 mm", "1.010")]
         [InlineData(DimLinearUnitConstants.igDimLinInch, DimTypeConstants.igDimTypeLinear, 0.0254, "1.00 in", "1.010")]
         [InlineData(DimAngularUnitConstants.igDimAngDegreesMinutesSeconds, DimTypeConstants.igDimTypeAngular, Math.PI / 4, "45.00 °", "45.010")]
         [InlineData(DimAngularUnitConstants.igDimAngRadians, DimTypeConstants.igDimTypeAngular, 1.0, "1.00 rad", "1.010")]
