@@ -147,7 +147,7 @@ Friend Class InternetHelper
        End Function
 
        ''' <summary>
-       ''' Returns the parsed version when it is equal to or above CurrentVersion. Otherwise, or
+       ''' Returns the parsed version when it is above CurrentVersion. Otherwise, or
        ''' when the text does not parse, it returns 0.0, and callers read its Major of 0 as nothing
        ''' newer.
        ''' </summary>
@@ -157,7 +157,7 @@ Friend Class InternetHelper
            If CurrentVersion.Major > 0 Then
                Version.TryParse(NewVersion, tversion)
                If tversion IsNot Nothing Then
-                   If CurrentVersion.CompareTo(tversion) <= 0 Then
+                   If CurrentVersion.CompareTo(tversion) < 0 Then
                        Return tversion
                    End If
                End If

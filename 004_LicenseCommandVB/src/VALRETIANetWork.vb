@@ -51,6 +51,8 @@ Friend Class VALRETIANetwork
                        ' terminator the API writes after the name.
                        root = sb.Trim                              '   Replace with correct share
                        root = root.Remove(root.Length - 1, 1)      '   remove last character
+                   Else                                            ' not found
+                       root = di.Root.FullName                     '   keep the drive root with its backslash
                    End If
                    ReturnValue = Recombine(root, di)               ' yes, then recombine
                Else                                                ' No Unknown USB Drive etc..
