@@ -125,9 +125,9 @@ Friend Class Multibody
             If MaxFeatureIndex > 0 Then
                 If Not FlatModels.Count < MaxFeatureIndex Then
                     FlatModel = FlatModels.Item(MaxFeatureIndex)
-                    ' The body name is read from Models at the same index as the chosen flat
-                    ' model.
-                    g_Logging.WriteLog(4, "Found Flat model from  : " & Models.Item(MaxFeatureIndex).BodyName)
+                    ' The chosen flat model is logged by its index; Models may hold fewer
+                    ' bodies than there are flat models.
+                    g_Logging.WriteLog(4, "Found Flat model: " & MaxFeatureIndex.ToString())
                 Else
                     g_Logging.WriteLog(4, "No Flat model found")
                 End If

@@ -464,10 +464,10 @@ BypassUpdate:
                 Else
                     ' not current
                     dDensity = rho1 / 1000
-                    ' A recompute only happens when the density is above 1 kg/dm3. A model with a
-                    ' lower stored density gets zero values and False even though an update was
-                    ' requested. The only caller passes bDoUpdate as True.
-                    If (bDoUpdate Or Status = 2) And dDensity > 1 Then
+                    ' A recompute only happens with a density above 0. A model without a density
+                    ' gets zero values and False even though an update was requested. The only
+                    ' caller passes bDoUpdate as True.
+                    If (bDoUpdate Or Status = 2) And dDensity > 0 Then
                         ' auto update ON or Part geometry modified
                         acc1 = AccuracyValue
                         rho1 = dPartDensity

@@ -204,7 +204,7 @@ Module SE_SheetMetal
                 g_Logging.WriteLog("PSM ", 2, "Begin SheetMetal properties: " & oDoc.Name)
                 ' The flat pattern is read only when one of the values it supplies is published as
                 ' a variable or a property.
-                If _BendsPublish.VariableEnabled Or _BendsPublish.PropertyEnabled Or _CutLengthPublish.VariableEnabled Or _CutLengthPublish.PropertyEnabled Or _MaxBendLengthPublish.VariableEnabled Or _MaxBendLengthPublish.PropertyEnabled Then
+                If _BendsPublish.VariableEnabled Or _BendsPublish.PropertyEnabled Or _CutLengthPublish.VariableEnabled Or _CutLengthPublish.PropertyEnabled Or _MaxBendLengthPublish.VariableEnabled Or _MaxBendLengthPublish.PropertyEnabled Or mbSplitFlatPropEnabled Then
                     bModelChanged = GetSheetMetalPropsFromFlat(oDoc, dCutX, dCutY, nBendCount, dCutLength, dMaxBendLength)
                 End If
 
@@ -545,9 +545,10 @@ Module SE_SheetMetal
     Private Function GetFlatProps(ByVal oModel As SolidEdgePart_VALRETIA.FlatPatternModel, ByRef CutX As Double, ByRef CutY As Double, ByRef nBendCount As Integer, ByRef dCutLength As Double, ByRef dMaxBendLength As Double) As Boolean
 
         Dim iMsg As Integer
-        Dim myfaces As List(Of Face) = Nothing
-        Dim cutEdges As List(Of Edge) = Nothing
-        Dim bendEdges As List(Of Edge) = Nothing
+        Dim myfaces As New List(Of Face)
+        Dim cutEdges As New List(Of Edge)
+        Dim bendEdges As New List(Of Edge)
+        Dim bFlatRead As Boolean = True
 
         dMaxBendLength = 0.0
         dCutLength = 0.0
@@ -585,6 +586,8 @@ Module SE_SheetMetal
             dMaxBendLength = SE_GeoHelper.GetMaximalLength(bendEdges)
             dCutLength = SE_GeoHelper.GetTotalLength(cutEdges)
         Catch ex As System.Exception
+            ' A failed update or geometry query leaves the values unread.
+            bFlatRead = False
         End Try
 
         ' The faces and edges are COM objects and are released one by one once the lengths have
@@ -600,7 +603,7 @@ Module SE_SheetMetal
         For Each prop As Edge In bendEdges
             ReleaseCOM(prop) : prop = Nothing
         Next
-        Return True
+        Return bFlatRead
 
     End Function
 

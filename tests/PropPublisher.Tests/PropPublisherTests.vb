@@ -58,13 +58,17 @@ Public Class PropPublisherTests
                      Props(part, "MassNumber", "MassUnit", "VolumeNumber", "VolumeUnit", "SurfaceNumber", "SurfaceUnit", "__PAP_Phys_Version"))
         ' Saved while another document is active, an unchanged part keeps its values ...
         part.Properties.Item("Custom").Item("MassNumber").Value = 1.0
-        session.Open("plate.par")
+        Dim plate As Object = session.Open("plate.par")
         session.Run(Sub() part.Save())
         Assert.Equal("1", ToolSession.Prop(part, "MassNumber"))
         ' ... and a changed one (the density is doubled) is calculated again.
         part.SetGlobalParameter(1, 15700)
         session.Run(Sub() part.Save())
         Assert.Equal({"1.57", "1"}, Props(part, "MassNumber", "__PAP_Phys_Version"))
+        ' A material lighter than 1 kg/dm3 is calculated too.
+        plate.SetGlobalParameter(1, 700)
+        session.Run(Sub() plate.Save())
+        Assert.Equal("0.07", ToolSession.Prop(plate, "MassNumber"))
     End Sub
 
     <Fact>
@@ -76,6 +80,26 @@ Public Class PropPublisherTests
                            "MaxBendLengthNumber", "MaxBendLengthUnit", "CutLengthNumber", "CutLengthUnit", "CutVelocityNumber", "CutVelocityUnit", "CutTimeNumber", "CutTimeUnit"))
         Assert.Equal("CutLength / CutVelocity", sheet.Variables.Translate("CutTime").Formula)
         Assert.Empty(session.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub TheFlatSizeAloneReadsTheRichestFlatPatternAndOneThatCannotBeMeasuredPublishesNoFlatValues()
+        session.Initialize("ToolGlobalPropertiesModel/BendsVariableName=", "ToolGlobalPropertiesModel/BendsPropertyNumberName=",
+                           "ToolGlobalPropertiesModel/MaxBendLengthVariableName=", "ToolGlobalPropertiesModel/MaxBendLengthPropertyNumberName=",
+                           "ToolGlobalPropertiesModel/CutLengthVariableName=", "ToolGlobalPropertiesModel/CutLengthPropertyNumberName=")
+        Dim xml As XDocument = XDocument.Load(IO.Path.Combine(session.Folder, "sheet.psm"))
+        Dim flat As XElement = xml.Root.Element("FlatPattern")
+        ' A second flat pattern with more features than the first, beside one design body ...
+        flat.AddAfterSelf(New XElement(flat))
+        flat.ElementsAfterSelf().First().SetAttributeValue("Features", 2)
+        xml.Save(IO.Path.Combine(session.Folder, "richer.psm"))
+        ' ... and a flat pattern without a body to measure.
+        flat.ElementsAfterSelf().First().Remove()
+        flat.Element("Body").Remove()
+        xml.Save(IO.Path.Combine(session.Folder, "bodiless.psm"))
+        Assert.Equal({"203.1", "50"}, Props(Save("sheet.psm"), "FlatXNumber", "FLatYNumber"))
+        Assert.Equal({"203.1", "50"}, Props(Save("richer.psm"), "FlatXNumber", "FLatYNumber"))
+        Assert.Equal({"2", Nothing, Nothing}, Props(Save("bodiless.psm"), "ThicknessNumber", "FlatXNumber", "FLatYNumber"))
     End Sub
 
     <Fact>
