@@ -117,9 +117,9 @@ Public Class VALRETIATool
             End If
 
         Else
-            ' To get past this point with an empty GlobalPath, SEApplication must be Nothing.
-            ' _ToolOptions is shared, so it then holds whatever an earlier call set.
-            If Not SEApplication Is Nothing Then Return False
+            ' To get past this point with an empty GlobalPath, SEApplication must be Nothing and
+            ' an earlier call must have set the shared _ToolOptions, which is then used.
+            If Not SEApplication Is Nothing Or _ToolOptions Is Nothing Then Return False
         End If
 
         g_Logging.WriteLog("TOOL", LogLevels.General, "global options : " + _ToolOptions.GlobalPath)
@@ -163,7 +163,7 @@ Public Class VALRETIATool
 
         ' User changes are saved before the shared options are cleared. Since _ToolOptions is
         ' shared, clearing it affects every instance.
-        _ToolOptions.SaveMyUserChanges()
+        If _ToolOptions IsNot Nothing Then _ToolOptions.SaveMyUserChanges()
         'Disconnect events that are used only for TC SE Version 223
         DisconnectDMEvents()
         _ToolOptions = Nothing

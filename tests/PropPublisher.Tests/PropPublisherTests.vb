@@ -34,6 +34,10 @@ Public Class PropPublisherTests
         IO.File.Copy(IO.Path.Combine(ToolSession.Root, "install", "GlobalPrefs", "AdvProp.xml"), IO.Path.Combine(session.Folder, "AdvProp.xml"))
         Assert.True(session.Tool.InitializeToolEx("en-US", session.App, session.Folder))
         Assert.Single(session.Messages)
+        ' Terminated, then started without a host and a global folder: no options to start from.
+        session.Tool.TerminateTool()
+        Assert.False(session.Tool.InitializeTool("en-US", Nothing))
+        session.Tool.TerminateTool()
     End Sub
 
     <Fact>
