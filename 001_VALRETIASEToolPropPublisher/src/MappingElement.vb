@@ -17,8 +17,8 @@ Friend Class MappingElement
     Public NegateCondition As Boolean = False
     Public NoDialogWhenKeyFound As Boolean
 
-    Public DestColl As String
-    Public DestProp As String
+    Public DestColl As String = ""
+    Public DestProp As String = ""
     ''' <summary>
     ''' The default "string" matches the default of PropertyElement.ValueType.
     ''' </summary>

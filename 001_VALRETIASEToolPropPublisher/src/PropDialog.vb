@@ -599,7 +599,9 @@ Friend Class PropDialog
 
     Private Sub CboMaterial_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs)
         ' Entries starting with "--" are drawn in coral without a selection background. In the
-        ' first table, picking one is undone by CboMaterial_SelectedIndexChanged.
+        ' first table, picking one is undone by CboMaterial_SelectedIndexChanged. Without a
+        ' selection (index -1) there is no entry to draw.
+        If e.Index < 0 Then Return
         If IsItemDisabled(CboMaterial.Items(e.Index).ToString()) Then
             e.Graphics.DrawString(CboMaterial.Items(e.Index).ToString, myFont, Brushes.Coral, e.Bounds)
         Else

@@ -139,9 +139,9 @@ Friend Class PropertiesIntern
         If (prop.ValueType = "string") Then
             Return SaveProperty(document, prop.PropCollection, prop.PropName, prop.Value)
         ElseIf (prop.PropCollection = "Custom") Then
-            ' A "!" prefix is passed to SetDocCustomProperty when ValueTyped compares equal to
-            ' Nothing.
-            If prop.ValueTyped = Nothing Then
+            ' A "!" prefix is passed to SetDocCustomProperty when ValueTyped is Nothing, i.e. the
+            ' value did not parse.
+            If prop.ValueTyped Is Nothing Then
                 Return SEProperties.SetDocCustomProperty(document, "!" & prop.PropName, prop.ValueTyped)
             Else
                 Return SEProperties.SetDocCustomProperty(document, prop.PropName, prop.ValueTyped)

@@ -68,7 +68,7 @@ Friend Module SE_AskProperties
          g_Logging.WriteLog("CONF", 0, 0, "Width1: " & CStr(DialogData.nFieldWidth1) & ", Width2: " & CStr(DialogData.nFieldWidth2) & _
                    ", Std. Color: " & DialogData.StdColor & ", Mand.Color: " & DialogData.MandColor)
          g_Logging.WriteLog("CONF", 0, 0, "Flags: R= Value required, D= in Draft, A= in Assembly, F= copy from filename, M= Material")
-         For Index = 0 To GConfig.GlobalConfigExtended.DialogFields.Count - 1
+         For Index = 0 To PropFields.Count - 1
             g_Logging.WriteLog("CONF", 0, 0, "FormField " & CStr(Index) & PropFields.Item(Index).ToString())
          Next
       Else
@@ -347,7 +347,7 @@ Friend Module SE_AskProperties
    End Sub
 
    Private Function PartMaterialNameFromGlobal(ByVal oDoc As SolidEdgeDocument) As String
-      Dim v As Object = Nothing
+      Dim v As Object = ""
 
       If oDoc Is Nothing Then Return ""
 

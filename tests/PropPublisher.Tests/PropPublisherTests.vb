@@ -247,10 +247,16 @@ Public Class PropPublisherTests
                                             materials.SelectedIndex = i
                                             If materials.SelectedIndex = -1 Then rejected.Add(CStr(materials.Items(i)))
                                         Next
+                                        ' Painted while nothing is selected.
+                                        Using g As Drawing.Graphics = materials.CreateGraphics()
+                                            GetType(ComboBox).GetMethod("OnDrawItem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(
+                                                materials, {New DrawItemEventArgs(g, materials.Font, materials.ClientRectangle, -1, DrawItemState.None)})
+                                        End Using
                                         ToolSession.Click(d, "BtnCancel")
                                     End Sub)
         session.Run(Sub() part.Save())
         Assert.Equal({"-- Recently used materials --", "-- Favorite materials --"}, rejected)
+        Assert.Empty(session.Messages)
     End Sub
 
     <Fact>
@@ -297,6 +303,13 @@ Public Class PropPublisherTests
     <Fact>
     Public Sub OpeningAppliesTheMappedMaterialUnderTeamcenterOnlyToAnUnreleasedRevision()
         Initialize("Mapping")
+        ' Entries that can't be used, a key of a negation mark alone and a mapping without its destination, are passed over.
+        Dim prefs As XDocument = XDocument.Load(IO.Path.Combine(session.Folder, "AdvProp.xml"))
+        prefs.Root.Element("ToolGlobalPropertiesExtended").Element("PropertyMappings").Add(
+            XElement.Parse("<MappingDefinition><KeyProperty>!</KeyProperty><Mapping>Custom|A:a</Mapping></MappingDefinition>"),
+            XElement.Parse("<MappingDefinition><KeyProperty/><Mapping>:b</Mapping></MappingDefinition>"))
+        prefs.Save(IO.Path.Combine(session.Folder, "AdvProp.xml"))
+        Assert.True(session.Tool.InitializeToolEx("en-US", session.App, session.Folder))
         Dim materials As New List(Of String)
         Dim block As Object = session.Open("block.par")
         materials.Add(Material(block))
@@ -328,9 +341,10 @@ Public Class PropPublisherTests
                    "<MappingDefinition><KeyProperty>Custom|Project|{==}|SummaryInformation|Title</KeyProperty><Mapping>Custom|C:same</Mapping></MappingDefinition>" &
                    "<MappingDefinition><KeyProperty>Custom|Project|*</KeyProperty><Mapping>Custom|D|double:&lt;Custom|DiameterNumber&gt;</Mapping></MappingDefinition>" &
                    "<MappingDefinition><KeyProperty>Custom|Project|P-8</KeyProperty><Mapping>Custom|E:P-8</Mapping></MappingDefinition>" &
-                   "<MappingDefinition><KeyProperty/><Mapping>Custom|F:&lt;Custom|Missing&gt; &lt;Project&gt;</Mapping></MappingDefinition>")
+                   "<MappingDefinition><KeyProperty/><Mapping>Custom|F:&lt;Custom|Missing&gt; &lt;Project&gt;</Mapping></MappingDefinition>" &
+                   "<MappingDefinition><KeyProperty/><Mapping>Custom|G|double:0</Mapping></MappingDefinition>")
         Dim part As Object = Save("block.par")
-        Assert.Equal({Nothing, "6061", Nothing, "12", Nothing, Nothing}, Props(part, "A", "B", "C", "D", "E", "F"))
+        Assert.Equal({Nothing, "6061", Nothing, "12", Nothing, Nothing, "0"}, Props(part, "A", "B", "C", "D", "E", "F", "G"))
         Assert.IsType(Of Double)(part.Properties.Item("Custom").Item("D").Value)
     End Sub
 
@@ -339,6 +353,8 @@ Public Class PropPublisherTests
         Initialize("Dialog")
         Dim prefs As XDocument = XDocument.Load(IO.Path.Combine(session.Folder, "AdvProp.xml"))
         prefs.Root.Element("ToolGlobalPropertiesExtended").Element("PropertyMappings").RemoveNodes()
+        ' A field named without its collection is left out.
+        prefs.Root.Element("ToolGlobalPropertiesExtended").Element("DialogFields").Add(XElement.Parse("<DialogField><PropertyName>Remark</PropertyName><PropertyTitle>Remark</PropertyTitle></DialogField>"))
         prefs.Save(IO.Path.Combine(session.Folder, "AdvProp.xml"))
         Assert.True(session.Tool.InitializeToolEx("en-US", session.App, session.Folder))
         Dim part As Object = session.Open("block.par")
