@@ -599,7 +599,7 @@ Module SE_Asm
                                                 If bErrorSurface Then
                                                     '------ display user dialog for error handling
                                                     bErrorSurface = True
-                                                    If _DisplayErrors > 0 Or (_DisplayErrors = ToolOptionsValues.AsmSumErrorMode.OnlyFirstError And Not bErrorSurface) Then
+                                                    If _DisplayErrors > 0 Or _DisplayErrors = ToolOptionsValues.AsmSumErrorMode.OnlyFirstError Then
                                                         If (VariableError = VariableReturnStatus.NotFound) Then
                                                             g_Logging.WriteLog(1, "Show User Dialog: no Variable (GetVariableValue)")
                                                             MsgBox(VALRETIATool.MyNls.GetNLString("Messages.ErrVariable", lLocaleID, _SurfacePublish.VariableRealName, oDocument.Name) & IIf(_DisplayErrors > 0, "", vbCrLf & VALRETIATool.MyNls.GetNLString("Messages.MsgNoMoreErrors", lLocaleID)).ToString, MsgBoxStyle.SystemModal, _LocalToolName)

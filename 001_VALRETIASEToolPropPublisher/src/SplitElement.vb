@@ -100,6 +100,7 @@ Public Class SplitElement
             ' decimals.
             _PRawValName = value.Trim()
             _PValName = _PRawValName
+            _PValDelete = False
 
             ' A leading "!" marks the property value for deletion. The marker is stripped before
             ' the collection and rounding parts are parsed.
@@ -149,6 +150,7 @@ Public Class SplitElement
         Set(ByVal value As String)
             _PRawUOMName = value.Trim()
             _PUOMName = _PRawUOMName
+            _PUOMDelete = False
             ' An "!" on its own is not treated as a delete marker. The name becomes empty and the
             ' delete flag is cleared.
             If _PRawUOMName.StartsWith("!") Then
@@ -291,6 +293,7 @@ Public Class VarSplitElement : Inherits SplitElement
         Set(ByVal value As String)
             _VRawName = value.Trim()
             _VName = _VRawName
+            _VDelete = False
 
             If _VRawName.StartsWith("!") Then
                 _VDelete = True

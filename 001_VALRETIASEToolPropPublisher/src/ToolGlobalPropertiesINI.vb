@@ -414,6 +414,7 @@ Class ToolGlobalPropertiesINI
 		
 		'property dialog options
 		ReadOptionEntry(CONF_PROPS_SPECIAL_CUSTOMER, "", Customer)
+		ReadOptionEntry(CONF_PROPS_SHOW_FAVORITE_MATERIALS, False, ShowFavoriteMaterials)
 		ReadOptionEntry(CONF_PROPS_LABEL_WIDTH, 1400, TitleWidth)
 		ReadOptionEntry(CONF_PROPS_VALUE_WIDTH, 3600, FieldWidth)
 		ReadOptionEntry(CONF_PROPS_VALUE_COLOR_STD, "&H00FFFF80", FieldColorStd)
