@@ -92,7 +92,7 @@ Public Class VALRETIATool
 
   Public Function InitializeToolEx(Language As String, ByRef SEApplication As Object, GlobalPath As String) As Boolean Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.InitializeToolEx
     If SEApplication Is Nothing Then
-      Return Initialize(Language, Nothing, Nothing, "")
+      Return Initialize(Language, Nothing, Nothing, GlobalPath)
     Else
       Return Initialize(Language, Nothing, TryCast(SEApplication, SEFW.Application), GlobalPath)
     End If
@@ -237,8 +237,10 @@ Public Class VALRETIATool
     ' Debug-Ausgabe ein/ausrücken
     VALRETIAIndentConverter.Indent = 2
     _logger.Debug("Start VALRETIA Tool")
-    _logger.Debug("global options : " + _ToolOptions.GlobalConfigFilename)
-    _logger.Debug("private options: " + _ToolOptions.PrivatePrefsFilename)
+    If _ToolOptions IsNot Nothing Then
+      _logger.Debug("global options : " + _ToolOptions.GlobalConfigFilename)
+      _logger.Debug("private options: " + _ToolOptions.PrivatePrefsFilename)
+    End If
     VALRETIAIndentConverter.Indent = 0
 
 
@@ -251,8 +253,8 @@ Public Class VALRETIATool
 
   Public Function TerminateTool() As Boolean Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.TerminateTool
     ' User changes are saved before references are released, because _ToolOptions is still needed
-    ' here.
-    _ToolOptions.SaveMyUserChanges()
+    ' here; without a global path no options were made.
+    If _ToolOptions IsNot Nothing Then _ToolOptions.SaveMyUserChanges()
 
     ' Release object references.
     _CommandTexts = Nothing
@@ -543,9 +545,8 @@ Public Class LangTranslationsInit
       Return False
     End If
 
-    ' Example: LangIDs 1, 2 and 4 give new ID 5; on an empty table Max throws
-    ' InvalidOperationException.
-    Dim theNewId As Integer = (From L In Dataset.Tables(DT_LAN) Select L.Field(Of Integer)("LangID")).Max + 1
+    ' Example: LangIDs 1, 2 and 4 give new ID 5; an empty table gives ID 1.
+    Dim theNewId As Integer = (From L In Dataset.Tables(DT_LAN) Select L.Field(Of Integer)("LangID")).DefaultIfEmpty().Max + 1
     ' The values must follow the table's column order.
     Dataset.Tables(DT_LAN).Rows.Add(theNewId, LangLocal.ToUpper(), LangLong)
     _DataChanged = True
@@ -560,7 +561,7 @@ Public Class LangTranslationsInit
     End If
 
     ' Same max-plus-one rule as for languages; category names are stored uppercase.
-    Dim theNewId As Integer = (From L In Dataset.Tables(DT_CAT) Select L.Field(Of Integer)(DF_CAT_ID)).Max() + 1
+    Dim theNewId As Integer = (From L In Dataset.Tables(DT_CAT) Select L.Field(Of Integer)(DF_CAT_ID)).DefaultIfEmpty().Max() + 1
     Dataset.Tables(DT_CAT).Rows.Add(theNewId, CatName.ToUpper())
     _DataChanged = True
     Return True

@@ -31,6 +31,23 @@ Public Class ToleranceTableTests
     End Sub
 
     <Fact>
+    Public Sub WithoutApplicationOrGlobalFolderTheToolStartsAndEnds()
+        session.Load()
+        session.ClearShared("VALRETIATool", "_ToolOptions")
+        Assert.True(session.Tool.InitializeTool("en-US", Nothing))
+        Assert.Equal(3, session.Tool.GetCommandCount())
+        Assert.True(session.Tool.TerminateTool())
+        session.Tool = Nothing
+    End Sub
+
+    <Fact>
+    Public Sub WithoutApplicationTheToolReadsTheGivenGlobalFolder()
+        Assert.True(session.Initialize(withApplication:=False))
+        Assert.True(File.Exists(Path.Combine(session.GlobalPath, "Translations.xml")))
+        Assert.Empty(session.Messages)
+    End Sub
+
+    <Fact>
     Public Sub RefreshTableDrawsOneRowPerTolerancedDimensionAndReplacesItself()
         session.Initialize()
         session.OpenDraft(ThreeDimensions)

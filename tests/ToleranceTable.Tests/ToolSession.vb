@@ -33,14 +33,28 @@ Friend Class ToolSession
         Return Path.Combine(dir, "install")
     End Function
 
-    ''' <summary>Starts the tool; withPrefs copies the shipped ClsTab.xml into the global folder.</summary>
-    Public Function Initialize(Optional withPrefs As Boolean = True) As Boolean
-        If withPrefs Then File.Copy(Path.Combine(InstallDir, "GlobalPrefs", "ClsTab.xml"), Path.Combine(GlobalPath, "ClsTab.xml"))
+    ''' <summary>Loads the tool's classes from Tools/ as the host does, without starting the tool.</summary>
+    Public Sub Load()
         Dim asm As Assembly = Assembly.LoadFrom(Path.Combine(InstallDir, "Tools", "VALRETIASEToolToleranceTable.dll"))
         Info = CType(asm.CreateInstance("VALRETIA.SETool.ToleranceTable.VALRETIAToolInfo"), IPBUToolInfo)
         Tool = CType(asm.CreateInstance("VALRETIA.SETool.ToleranceTable.VALRETIATool"), IPBUTool)
-        Info.SetLanguage("en-US")
-        Return Answering(Function() Tool.InitializeToolEx("en-US", Application, GlobalPath))
+    End Sub
+
+    ''' <summary>Clears a shared field of one of the tool's classes, as a host process that starts afresh has it.</summary>
+    Public Sub ClearShared(className As String, field As String)
+        Tool.GetType().Assembly.GetType("VALRETIA.SETool.ToleranceTable." & className).
+            GetField(field, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>Starts the tool; withPrefs copies the shipped ClsTab.xml into the global folder. A tool
+    ''' already loaded is started as it is, without setting its info's language.</summary>
+    Public Function Initialize(Optional withPrefs As Boolean = True, Optional withApplication As Boolean = True) As Boolean
+        If withPrefs Then File.Copy(Path.Combine(InstallDir, "GlobalPrefs", "ClsTab.xml"), Path.Combine(GlobalPath, "ClsTab.xml"))
+        If Tool Is Nothing Then
+            Load()
+            Info.SetLanguage("en-US")
+        End If
+        Return Answering(Function() Tool.InitializeToolEx("en-US", If(withApplication, Application, Nothing), GlobalPath))
     End Function
 
     ''' <summary>Opens a copy of a draft file holding the given sheet content, its distance unit in mm (17) unless given.</summary>
