@@ -245,8 +245,8 @@ Friend Class TolTableProperties
         End If
 
         ' Each entry carries its ETableForm key, so a selection binds to the enum value rather
-        ' than to the list position.
-        If TableColumnsList.Count <= 0 Then
+        ' than to the list position. Like the alignment list, it stays empty without an NLS.
+        If TableColumnsList.Count <= 0 AndAlso nls IsNot Nothing Then
             TableColumnsList.Add(New KeyValuePair(Of ETableForm, String)(ETableForm.Tolerances, nls.GetNLString("FormMain.ToolBarDD1", dummy)))
             TableColumnsList.Add(New KeyValuePair(Of ETableForm, String)(ETableForm.Limits, nls.GetNLString("FormMain.ToolBarDD2", dummy)))
             TableColumnsList.Add(New KeyValuePair(Of ETableForm, String)(ETableForm.TolerancesLimits, nls.GetNLString("FormMain.ToolBarDD3", dummy)))
@@ -634,8 +634,7 @@ Friend Class TolTableProperties
 
     ''' <summary>
     ''' Builds the tooltip argument by joining every entry after the empty one. For example,
-    ''' {"", "en", "fr"} gives "en,fr". Outside multi-language mode this assumes LangList holds
-    ''' at least one language after index 0.
+    ''' {"", "en", "fr"} gives "en,fr", and {""} an empty list.
     ''' </summary>
     <Browsable(False)> Public ReadOnly Property LangTipWPF As String
         Get
@@ -648,7 +647,7 @@ Friend Class TolTableProperties
                                        New String() {_TablePreferences.PrimaryLanguage, _TablePreferences.SecondaryLanguages})
             Else
                 langText = ""
-                langText = LangList(1)
+                If LangList.Count > 1 Then langText = LangList(1)
                 For index As Integer = 2 To LangList.Count - 1
                     langText &= "," & LangList(index)
                 Next
@@ -736,6 +735,7 @@ Friend Class TolTableProperties
 
         If String.IsNullOrEmpty(lang) Or _TablePreferences.DoMultiLanguage Then
             _SecondLangNls = Nothing
+            OnPropertyChanged("TextHeadersSecLang")
             Return True
         End If
 
@@ -746,6 +746,7 @@ Friend Class TolTableProperties
         If Not _SecondLangNls.LastError = "" Then
             MsgBox("Language file error: " & _SecondLangNls.LastError, MsgBoxStyle.Exclamation, "Tolerance Table")
             _SecondLangNls = Nothing
+            OnPropertyChanged("TextHeadersSecLang")
             Return False
         End If
         ' Reads the keys Table.Header1 to Table.Header<ColumnCount>. With the default of 5

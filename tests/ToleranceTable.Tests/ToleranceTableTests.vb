@@ -63,6 +63,17 @@ Public Class ToleranceTableTests
     End Sub
 
     <Fact>
+    Public Sub RefreshTableDrawsForAHostThatNeverSetTheToolInfosLanguage()
+        session.Load()
+        session.ClearShared("VALRETIAToolInfo", "_Nls")
+        session.Initialize()
+        session.OpenDraft(ThreeDimensions)
+        session.RunCommand(0)
+        Assert.Empty(session.Messages)
+        Assert.Equal(6, session.TableTexts().Count)
+    End Sub
+
+    <Fact>
     Public Sub EraseTableRemovesTableAndStoredSettings()
         session.Initialize()
         session.OpenDraft(ThreeDimensions)
