@@ -370,8 +370,7 @@ Partial Friend Class CommandHandler
         End If
     End Sub
     Private Sub Cmd_KeyPress(ByRef KeyAscii As Short)
-        MessageBox.Show("objCmd_KeyPress")
-        _CmdDefinition.ToolSteps.DoStepKeyPress(KeyAscii)
+        If _CmdDefinition.ToolSteps.DoStepKeyPress(KeyAscii) = CommandSteps.CommandStepsResult.AbortCommand Then TerminateCommand()
     End Sub
 
     'Mouse Events

@@ -10,10 +10,10 @@ Class ConverterMeterToMillimeterString
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
         Try
             If TypeOf (value) Is Double Then
-                ' For example, 0.0125 m gives "12.50" mm with two decimals. The decimal separator
-                ' follows the current culture of the thread.
+                ' For example, 0.0125 m gives "12,50" mm with two decimals and a comma as the
+                ' decimal separator, whatever the culture of the thread.
                 Dim conVersion As String = String.Format("{0:0.00}", CDbl(value) * 1000)
-                conVersion.Replace(".", ",")
+                conVersion = conVersion.Replace(".", ",")
                 Return conVersion
             End If
         Catch
@@ -27,10 +27,10 @@ Class ConverterMeterToMillimeterString
         Try
             If TypeOf (value) Is String Then
                 Dim i As String = DirectCast(value, String)
-                i.Replace(",", ".")
-                ' Divides by 1000 to get back to metres, parsing with the current culture. Text
-                ' that does not parse gives 0.0.
-                Return (System.Convert.ToDouble(i) / 1000)
+                i = i.Replace(",", ".")
+                ' Divides by 1000 to get back to metres, parsing the point as the decimal
+                ' separator. Text that does not parse gives 0.0.
+                Return (System.Convert.ToDouble(i, CultureInfo.InvariantCulture) / 1000)
             End If
         Catch ex As Exception
             Return 0.0
