@@ -319,6 +319,7 @@ Friend Class SE_Table
         oElements = ThisSheet.TextBoxes
         'Delete on all possible layers...
         For Each oLayer In _SingleLangLayerNames
+            ToolBase.ReleaseCOM(tmpLayer)
             tmpLayer = SpecLayers.LookupByName(ThisSheet, oLayer)
             If Not tmpLayer Is Nothing Then
                 Try
@@ -783,6 +784,7 @@ Friend Class SE_Table
                     Finally
                         ToolBase.ReleaseCOM(oTexts)
                     End Try
+                    ToolBase.ReleaseCOM(oGroups)
                     ReadExistingTableArea = NewArea
                     Exit Function
                 End If
@@ -857,6 +859,7 @@ Friend Class SE_Table
             tempSE_Elements.Clear()
         Catch ex As Exception
         End Try
+        ToolBase.ReleaseCOM(SETextBoxes)
     End Sub
 
     Private Sub ZeichneDatenZeile(ByVal ThisSheet As Sheet, ByVal ElementsGroup As SolidEdgeFrameworkSupport_VALRETIA.Group, ByVal Row As RowInfo, ByVal XPos As Double, ByVal YPos As Double, ByVal XPositiveDirection As Boolean)
@@ -918,6 +921,7 @@ Friend Class SE_Table
             tempSE_Elements.Clear()
         Catch ex As Exception
         End Try
+        ToolBase.ReleaseCOM(SETextBoxes)
     End Sub
 
     Private Sub ClearLayerTable(ByRef TableTextBoxes As TextBoxes, ByRef TableLayer As Layer)

@@ -171,15 +171,17 @@ Module TolTabelle
         Try
             thisSheetSetup = _CurrentSheet.SheetSetup
             ' Any failure while reading the sheet is ignored. The info then starts without the
-            ' background name line.
+            ' background name line, and without a sheet setup it has no size lines.
             If _CurrentSheet.BackgroundVisible Then info = _CurrentSheet.Background.Name & vbLf
             IsTableOnSheet = SETable.FindTableOnSheet(_CurrentSheet)
         Catch ex As Exception
         End Try
         With VALRETIATool.ToolNls
             info &= .GetNLString("FormMainTab1.Dimensions")
-            info &= vbLf & .GetNLString("FormMainTab1.SheetHeight", FormatLength(thisSheetSetup.SheetHeight))
-            info &= vbLf & .GetNLString("FormMainTab1.SheetWidth", FormatLength(thisSheetSetup.SheetWidth))
+            If thisSheetSetup IsNot Nothing Then
+                info &= vbLf & .GetNLString("FormMainTab1.SheetHeight", FormatLength(thisSheetSetup.SheetHeight))
+                info &= vbLf & .GetNLString("FormMainTab1.SheetWidth", FormatLength(thisSheetSetup.SheetWidth))
+            End If
         End With
 
         ToolBase.ReleaseCOM(thisSheetSetup)
@@ -407,6 +409,7 @@ Module TolTabelle
 
         ' The Dimensions collection is 1-based.
         For i = 1 To i_dimNo
+            ToolBase.ReleaseCOM(d_Dim)
             d_Dim = thisDims.Item(i)
 
             Dim toleranceInfo As New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.Classes)
@@ -478,6 +481,8 @@ Module TolTabelle
                     End If
             End Select
         Next
+        ToolBase.ReleaseCOM(d_Dim)
+        ToolBase.ReleaseCOM(thisDims)
 
         Return DimListe
     End Function

@@ -140,7 +140,7 @@ Partial Friend Class FrmMain
             If NewTableGenerated Then
                 UpdateSheet(True, TolTableProperties.ETablePositionOption.CalculatedPosition)
             Else 'restore previous table state
-                If IsTableOnSheet = True Then
+                If IsTableOnSheet = True Or TableDeleted Then
                     If TableChanged Then
                         'restore previous tab attributes
                         Dim cmd As Command1Steps = CType(MyCommands.CurrentCommand.CmdDefinition.ToolSteps, Command1Steps)
@@ -229,8 +229,8 @@ Partial Friend Class FrmMain
             If DeleteTable Then
                 Delete_PasTab(MyCommands.CurrentCommand)
                 ClearWorkingPassTabAttributes()
-                ' After a delete there is no table left for Abort to remove.
-                NewTableGenerated = False
+                ' NewTableGenerated stays as it is, so Abort still tells a table made in this
+                ' session, which it leaves deleted, from an existing one, which it restores.
                 TableDeleted = True
                 TBBDelete.Enabled = False
             Else
