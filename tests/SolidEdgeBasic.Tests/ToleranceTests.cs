@@ -85,6 +85,7 @@ namespace SolidEdgeBasic.Tests
             d.DisplayType = DimDispTypeConstants.igUnitTolerance;
             var t = new SEDimToleranceInfo(d, true);
             var o = new SEDimTolInfo(d, true);
+            SEDimToleranceInfo.ProcessUnitTolerances = SEDimTolInfo.ProcessUnitTolerances = false;
             Assert.Equal((false, "+0.100", "-0.050", "12.600", "12.450"),
                          (t.TolError, t.UpperTolString, t.LowerTolString, t.UpperLimitString, t.LowerLimitString));
             Assert.Equal((false, "+0.100", "-0.050", "12.600", "12.450"),
