@@ -20,7 +20,7 @@ Module LicenseTool
         Dim parser As New CommandParser("VALRETIA License Utility")
         Dim installedTools As SEAddinTools = Nothing
 
-        parser.Argument("f", "filename", "License File Name", "Path to license file", 1,
+        parser.Argument("f", "filename", "License File Name", "Path to license file", CommandArgumentFlags.TakesParameter,
                             Sub(p, v) LicenseFile = v)
 
         parser.Argument("q", "query", "Query existing licenses",
@@ -29,13 +29,13 @@ Module LicenseTool
         parser.Argument("v", "Verbose", "Verbose output",
                         Sub(p, v) verbose = True)
 
-        parser.Argument("o", "off", "Switch off tools, format <x>[:<y>:...] (x, y are tool numbers or tool short names)", "switch off tool", 1,
+        parser.Argument("o", "off", "Switch off tools, format <x>[:<y>:...] (x, y are tool numbers or tool short names)", "switch off tool", CommandArgumentFlags.TakesParameter,
                             Sub(p, v) SwitchOff = v)
 
-        parser.Argument("g", "global", "Path to global preference files", "global preferences path", 1,
+        parser.Argument("g", "global", "Path to global preference files", "global preferences path", CommandArgumentFlags.TakesParameter,
                             Sub(p, v) globalPath = v)
 
-        parser.Argument("?", "help", "Shows the help screen.", 4, Sub(p, v) showHelp = True)
+        parser.Argument("?", "help", "Shows the help screen.", CommandArgumentFlags.HideInUsage, Sub(p, v) showHelp = True)
 
         parser.Parse()
 
