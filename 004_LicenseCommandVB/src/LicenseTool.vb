@@ -95,7 +95,7 @@ Module LicenseTool
                     Console.WriteLine(parser.GetHelp)
                 Else
                     Console.WriteLine("Set VALRETIA SE Tools Licenses" & IIf(verbose, " (verbose)", ""))
-                    Console.WriteLine("LicenseFile = " & LicenseFile.ToString)
+                    Console.WriteLine("LicenseFile = " & LicenseFile)
 
                     ReadLicenses(installedTools)
                 End If
