@@ -178,7 +178,7 @@ Friend Class MyProgramOptions
         Dim UserPrefPath As String
         Dim UserPrefFilename As String
         Dim TempFilename As String
-        Dim ToPrefVersion As Integer
+        Dim RC As Integer
         Dim OldOpt As TolTablePreferences0
         Dim NewOpt As TolTablePreferences = Nothing
         Dim retval As Boolean
@@ -217,7 +217,7 @@ Friend Class MyProgramOptions
             End Select
         Next
         If Not NewOpt Is Nothing Then _Options.AddGlobalOption(NewOpt)
-        MsgBox(VALRETIATool.ToolNls.GetNLString("MessageText.WrongPreferenceVersion", ToPrefVersion, _
+        MsgBox(VALRETIATool.ToolNls.GetNLString("MessageText.WrongPreferenceVersion", RC, _
                                                                  UserPrefFilename, System.IO.Path.GetDirectoryName(TempFilename)), _
                MsgBoxStyle.Exclamation)
 

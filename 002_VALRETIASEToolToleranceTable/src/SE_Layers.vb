@@ -113,11 +113,11 @@ Friend Class SE_Layers(Of T As {DraftLayer})
             ActivateLayer(DraftSheet, _BackupActiveLayer)
             For i = 1 To DraftSheet.Layers.Count
                 LayerName = DraftSheet.Layers.Item(i).Name
-                For Each DBACTLayer As T In _BackupLayers
+                For Each BackupLayer As T In _BackupLayers
                     ' Names match case-sensitively. Sheet layers missing from the backup keep
                     ' their current visibility.
-                    If LayerName = DBACTLayer.Name Then
-                        DraftSheet.Layers.Item(i).Show = DBACTLayer.Visible
+                    If LayerName = BackupLayer.Name Then
+                        DraftSheet.Layers.Item(i).Show = BackupLayer.Visible
                         Exit For
                     End If
                 Next

@@ -663,7 +663,7 @@ Module TolTabelle
 
         If TabAttributes.TablePreferences.AutoAlign Then
             ' Auto-docking needs the table's height for DimCount rows and its current width.
-            AutoDoc.GetAutoDockPosition(ThisSheet, TabAttributes, PosX, PosY, SETable.Height(DimCount), SETable.Width)
+            AutoDock.GetAutoDockPosition(ThisSheet, TabAttributes, PosX, PosY, SETable.Height(DimCount), SETable.Width)
         Else
             Dim tmpSheetSetup = ThisSheet.SheetSetup
             Select Case TabAttributes.SelectPosWPF

@@ -13,13 +13,13 @@ Partial Friend Class FrmMain
 
         Public Sub New()
             InitializeComponent()
-            AddHandler Me.VisibleChanged, AddressOf Form1_VisibleChanged
+            AddHandler Me.VisibleChanged, AddressOf frmMain_VisibleChanged
         End Sub
 
         ''' <summary>
         ''' When the dialog appears it takes the settings that the command prepared and shows them.
         ''' </summary>
-        Private Sub Form1_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub frmMain_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
             If Visible AndAlso FormTabAttributes Is Nothing Then
                 FormTabAttributes = CType(MyCommands.CurrentCommand.CmdDefinition.ToolSteps, Command1Steps).DisplayedTabAttributes
                 InitializeForm(MyCommands.CurrentCommand)

@@ -6,7 +6,7 @@ Imports VALRETIA.SETool.ToleranceTable.SolidEdge.Extensions
 ''' corner's edge offsets and moves along the sheet edge, away from the corner, past every
 ''' drawing view, text box and line it would cover. Elements on the table's own layers do not count.
 ''' </summary>
-Friend Module AutoDoc
+Friend Module AutoDock
 
     Friend Sub GetAutoDockPosition(ByVal ThisSheet As Sheet, ByVal TabAttributes As TolTableProperties, ByRef PosX As Double, ByRef PosY As Double, ByVal TableHeight As Double, ByVal TableWidth As Double)
         Dim prefs As TolTablePreferences = TabAttributes.TablePreferences
