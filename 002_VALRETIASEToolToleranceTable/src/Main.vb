@@ -337,7 +337,7 @@ Public Class VALRETIATool
 
   Public Sub StartCommand(CmdIndex As Short, ByRef SEDocument As Object) Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.StartCommand
     ' Indices 3 and above are ignored, since only three commands exist.
-    If Not _CommandsUnlocked OrElse CmdIndex >= 3 Then Return
+    If Not _CommandsUnlocked OrElse CmdIndex >= MY_TOOL_COMMAND_COUNT Then Return
 
     If SEDocument Is Nothing Then
       MsgBox("Keine Referenz auf SE Dokument")

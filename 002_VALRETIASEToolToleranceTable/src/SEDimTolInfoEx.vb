@@ -1,4 +1,5 @@
 Imports SolidEdgeFramework_VALRETIA
+Imports SolidEdgeFrameworkSupport_VALRETIA
 
 ''' <summary>
 ''' Adds the dimension style name and a validation result to the tolerance info.
@@ -54,11 +55,11 @@ Class SEDimTolInfoEx
             If HasClass Then
                 ' Dimension type checks come first, so a rejected type is reported even if
                 ' class or values are also invalid.
-                If Me.DimType = 3 Then
+                If Me.DimType = DimTypeConstants.igDimTypeAngular Then
                     ValidateError = EValidateError.NoAngularAllowed
-                ElseIf Me.DimType = 11 Or Me.DimType = 8 Then
+                ElseIf Me.DimType = DimTypeConstants.igDimTypeAngularCoordinate Or Me.DimType = DimTypeConstants.igDimTypeCoordinate Then
                     ValidateError = EValidateError.NoCoordinateAllowed
-                ElseIf Me.DimType = 7 Or Me.DimType = 6 Or Me.DimType = 10 Or Me.DimType = 12 Then
+                ElseIf Me.DimType = DimTypeConstants.igDimTypeArcAngle Or Me.DimType = DimTypeConstants.igDimTypeArcLength Or Me.DimType = DimTypeConstants.igDimTypeChamfer Or Me.DimType = DimTypeConstants.igDimTypeCurveLength Then
                     ValidateError = EValidateError.DimTypeNotAllowed
                 ElseIf String.IsNullOrEmpty(Me.Class) Then
                     ValidateError = EValidateError.CustomClassEmpty

@@ -254,7 +254,7 @@ Partial Friend Class FrmMain
 
         Private Sub Mouse_MouseClick(ByVal sButton As Short, ByVal sShift As Short, ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, ByVal pWindowDispatch As Object, ByVal lKeyPointType As Integer, ByVal pGraphicDispatch As Object)
             'Redirect to Step handler with value of sShift
-            If MyCommands.CurrentCommand.CmdDefinition.ToolSteps.DoStepMouseClick(sButton, sShift, dX, dY, dZ, lKeyPointType, pGraphicDispatch) = 0 Then
+            If MyCommands.CurrentCommand.CmdDefinition.ToolSteps.DoStepMouseClick(sButton, sShift, dX, dY, dZ, lKeyPointType, pGraphicDispatch) = CommandSteps.CommandStepsResult.AbortCommand Then
                 ' A return value of 0 from the step handler ends the command.
                 MyCommands.CurrentCommand.TerminateCommand()
             End If
