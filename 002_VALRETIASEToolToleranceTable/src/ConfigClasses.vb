@@ -271,9 +271,9 @@ Friend Class DimTolList
                     ' The value is scaled by 1000 and zero-padded to a fixed width so that the
                     ' string order of the sorted list follows dimension size. For example,
                     ' 0.0125 becomes "0000000012.5000".
-                    Key = Format(Val, "0000000000.0000") + ":" + .UpperTolString + ":" + .LowerTolString + ":" + DirectCast(TolInfo, SEDimInfo).SystemName
+                    Key = Format(Val, "0000000000.0000") + ":" + .UpperTolString + ":" + .LowerTolString + ":" + .SystemName
                 ElseIf .HasClass Then
-                    Key = Format(Val, "0000000000.0000") + ":" + .Class + ":" + DirectCast(TolInfo, SEDimInfo).SystemName
+                    Key = Format(Val, "0000000000.0000") + ":" + .Class + ":" + .SystemName
                 End If
                 ' Tolerance text, or the class, and the system name are part of the key, so
                 ' equal sizes with different tolerances stay separate while exact repeats are

@@ -341,7 +341,7 @@ Friend Class TolTableProperties
             Return _TablePreferences.TopL
         End Get
         Set(values As Double)
-            _TablePreferences.TopL = CDbl(values)
+            _TablePreferences.TopL = values
             OnPropertyChanged("TopLWPF")
         End Set
     End Property
@@ -381,7 +381,7 @@ Friend Class TolTableProperties
             Return _TablePreferences.BottomR
         End Get
         Set(values As Double)
-            _TablePreferences.BottomR = CDbl(values)
+            _TablePreferences.BottomR = values
             OnPropertyChanged("BottomRWPF")
         End Set
     End Property
