@@ -26,7 +26,6 @@ Class ConverterCornerSelection
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
         ' Returns the position named by the parameter whatever value is, so each box only ever
         ' writes its own position.
-        Dim i As TolTablePreferences.ETablePosition = CType(System.Convert.ToInt32(DirectCast(parameter, String)), TolTablePreferences.ETablePosition)
-        Return i
+        Return CType(System.Convert.ToInt32(DirectCast(parameter, String)), TolTablePreferences.ETablePosition)
     End Function
 End Class

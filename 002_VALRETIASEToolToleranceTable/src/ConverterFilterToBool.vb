@@ -19,8 +19,7 @@ Class ConverterFilterToBool
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
         ' Ignores value and returns the filter named by the parameter.
-        Dim thisFilter As TolTablePreferences.EDimFilterConstants = CType(System.Convert.ToInt32(DirectCast(parameter, String)), TolTablePreferences.EDimFilterConstants)
-        Return thisFilter
+        Return CType(System.Convert.ToInt32(DirectCast(parameter, String)), TolTablePreferences.EDimFilterConstants)
     End Function
 
 End Class

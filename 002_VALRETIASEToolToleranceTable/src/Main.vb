@@ -289,33 +289,27 @@ Public Class VALRETIATool
   ''' i must be 0 to 2; other values raise IndexOutOfRangeException, as in the getters below.
   ''' </summary>
   Public Function GetCommandText(i As Short) As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandText
-    Dim RetVal As String = _CommandTexts(i)
-    Return RetVal
+    Return _CommandTexts(i)
   End Function
 
   Public Function GetCommandDescription(i As Short) As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandDescription
-    Dim RetVal As String = _CommandToolTips(i)
-    Return RetVal
+    Return _CommandToolTips(i)
   End Function
 
   Public Function GetCommandStatusBar(i As Short) As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandStatusBar
-    Dim RetVal As String = _CommandStatusTexts(i)
-    Return RetVal
+    Return _CommandStatusTexts(i)
   End Function
 
   Public Function GetCommandGroup(i As Short) As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandGroup
-    Dim RetVal As String = _CommandGroups(i)
-    Return RetVal
+    Return _CommandGroups(i)
   End Function
 
   Public Function GetCommandIconFile(i As Short) As String Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandIconFile
-    Dim RetVal As String = _CommandIcons(i)
-    Return RetVal
+    Return _CommandIcons(i)
   End Function
 
   Public Function GetCommandStyle(i As Short) As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetCommandStyle
-    Dim RetVal As Integer = _CommandStyles(i)
-    Return RetVal
+    Return _CommandStyles(i)
   End Function
 
   Public Function GetHelpContext(i As Short) As Integer Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.GetHelpContext

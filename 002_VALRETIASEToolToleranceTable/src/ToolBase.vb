@@ -343,8 +343,7 @@ Friend Module ToolBase
     Friend Function RegistryPath() As String
         ' Built from MY_SE_VERSION and MY_SHORT_NAME, so changing either changes the returned
         ' path.
-        Dim ReturnPath As String = "VALRETIA\SE Tools\Version " & MY_SE_VERSION & "\Tools\" & MY_SHORT_NAME
-        Return ReturnPath
+        Return "VALRETIA\SE Tools\Version " & MY_SE_VERSION & "\Tools\" & MY_SHORT_NAME
     End Function
 
     Friend Function GetSEObjectCOMType(ByRef SEObject As Object) As Integer

@@ -58,13 +58,11 @@ Public Class ToolPrivatePreferences
 
     Public Function Save() As String
         Dim ser As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(ToolPrivatePreferences))
-        Dim serialString As String
         Dim sWriter1 As New System.IO.StringWriter
         ser.Serialize(sWriter1, Me)
         ' ToString reads the writer's buffer, so it still returns the text after Close.
         sWriter1.Close()
-        serialString = sWriter1.ToString
-        Return serialString
+        Return sWriter1.ToString
     End Function
 
     ''' <summary>
