@@ -637,9 +637,9 @@ Public Class LangTranslationsInit
     Dim table As New System.Data.DataTable
     table.TableName = Cat
     table.Columns.Add(New DataColumn(DF_TRAN_KEY, GetType(System.String)))
-    For Each LConum As String In LangList
-      table.Columns.Add(New DataColumn(LConum, GetType(System.String)))
-    Next LConum
+    For Each LangName As String In LangList
+      table.Columns.Add(New DataColumn(LangName, GetType(System.String)))
+    Next LangName
 
     ' The key column is the primary key, so adding a row with a duplicate key throws.
     table.PrimaryKey = {table.Columns(0)}

@@ -94,13 +94,13 @@ Friend Class ToolTranslations
     Private Shared Function GetLanguageNLS(ByVal lang As String) As Framework.Text.NLS
         If String.IsNullOrEmpty(lang) Then Return Nothing
         Dim languageFile As String = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
-        Dim newLangLayer As New Framework.Text.NLS("ClsTab", lang, ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath))
+        Dim langNls As New Framework.Text.NLS("ClsTab", lang, ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath))
         ' Any error text from loading counts as failure. The caller then gets Nothing and skips
         ' that language.
-        If Not newLangLayer.LastError = "" Then
+        If Not langNls.LastError = "" Then
             Return Nothing
         Else
-            Return newLangLayer
+            Return langNls
         End If
     End Function
 
