@@ -65,7 +65,7 @@ Class SEDimTolInfoEx
                     ValidateError = EValidateError.CustomClassEmpty
                 ElseIf Me.UpperTol = 0 And Me.LowerTol = 0 Then
                     ValidateError = EValidateError.UpperAndLowerZero
-                ElseIf HasUsedDefinedClass AndAlso (Me.LowerTol > Me.UpperTol) Then
+                ElseIf HasUserDefinedClass AndAlso (Me.LowerTol > Me.UpperTol) Then
                     ValidateError = EValidateError.LowerGreaterThanUpper
                 End If
             ElseIf HasTolerance Then

@@ -188,7 +188,7 @@ namespace VALRETIA.SolidEdge.Basic
         /// <summary>
         /// true, if the dimension has any user defined class symbol
         /// </summary>
-        public bool HasUsedDefinedClass
+        public bool HasUserDefinedClass
         {
             get { return _HasUserDefinedClass; }
         }

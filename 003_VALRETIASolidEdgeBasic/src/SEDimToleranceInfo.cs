@@ -180,7 +180,7 @@ namespace VALRETIA.SolidEdge.Basic
 			get { return _HasClass; }
 		}
 
-		public bool HasUsedDefinedClass
+		public bool HasUserDefinedClass
 		{
 			get { return _HasUserDefinedClass; }
 		}
