@@ -412,7 +412,7 @@ Module TolTabelle
             ToolBase.ReleaseCOM(d_Dim)
             d_Dim = thisDims.Item(i)
 
-            Dim toleranceInfo As New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.Classes)
+            Dim toleranceInfo As New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.ReadTolOrHole)
 
             Select Case dimFilter
                 Case TolTablePreferences.EDimFilterConstants.OnlyClasses
@@ -429,11 +429,11 @@ Module TolTabelle
                         DimListe.Add(toleranceInfo)
                         If toleranceInfo.HasHoleShaftClass Then
                             ' A hole/shaft class gives a second table entry for the same
-                            ' dimension, read in HoleShaft mode. If that second read fails
+                            ' dimension, read in ReadShaft mode. If that second read fails
                             ' validation, the first entry stays in the list and the dimension also
                             ' appears in the error list.
                             toleranceInfo =
-                                New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.HoleShaft)
+                                New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.ReadShaft)
                             toleranceInfo.ValidateTolerance()
                             If toleranceInfo.ValidateError > 0 Or toleranceInfo.TolError Then
                                 'errormessage add to list
@@ -456,7 +456,7 @@ Module TolTabelle
                         DimListe.Add(toleranceInfo)
                         If toleranceInfo.HasHoleShaftClass Then
                             toleranceInfo =
-                                New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.HoleShaft)
+                                New SEDimTolInfoEx(d_Dim, True, SEDimToleranceInfo.ToleranceClassReadMode.ReadShaft)
                             toleranceInfo.ValidateTolerance()
                             If toleranceInfo.ValidateError > 0 Or toleranceInfo.TolError Then
                                 'errormessage add to list

@@ -76,9 +76,7 @@ namespace VALRETIA.SolidEdge.Basic
 		public enum ToleranceClassReadMode
 		{
 			ReadTolOrHole = 0,
-			ReadShaft = 1,
-			Classes = ReadTolOrHole,
-			HoleShaft = ReadShaft
+			ReadShaft = 1
 		}
 
 		public SEDimToleranceInfo(Dimension SEDim, 

@@ -57,8 +57,8 @@ namespace SolidEdgeBasic.Tests
             Assert.Equal(("H7", "+0.021", " 0", "25.021", false), (h7.Class, h7.UpperTolString, h7.LowerTolString, h7.UpperLimitString, h7.TolError));
             Assert.Equal("+0.021", new SEDimTolInfo(Fit(25, "H7"), true).UpperTolString);
 
-            var hole = new SEDimToleranceInfo(Fit(25, "H7", "g6"), true, Mode.Classes);
-            var shaft = new SEDimToleranceInfo(Fit(25, "H7", "g6"), true, Mode.HoleShaft);
+            var hole = new SEDimToleranceInfo(Fit(25, "H7", "g6"), true, Mode.ReadTolOrHole);
+            var shaft = new SEDimToleranceInfo(Fit(25, "H7", "g6"), true, Mode.ReadShaft);
             Assert.Equal(("H7", "+0.021", " 0"), (hole.Class, hole.UpperTolString, hole.LowerTolString));
             Assert.Equal(("g6", "-0.007", "-0.020"), (shaft.Class, shaft.UpperTolString, shaft.LowerTolString));
             var other = new SEDimTolInfo(Fit(25, "H7", "g6"), true, SEDimTolInfo.ToleranceClassReadMode.ReadShaft);
