@@ -1,7 +1,6 @@
 using System;
 using System.Linq;
 using SolidEdgeFrameworkSupport_VALRETIA;
-using C = System.Globalization.CultureInfo;
 using System.Globalization;
 using System.IO;
 using System.Diagnostics;
@@ -713,7 +712,7 @@ namespace VALRETIA.SolidEdge.Basic
         }
         private bool ParseToleranceString(string Tol, out double Value)
         {
-            C invCult = new C("en-US");
+            CultureInfo invCult = new CultureInfo("en-US");
             string wStr;
             double wVal;
             bool result = false;
