@@ -578,13 +578,12 @@ namespace VALRETIA.SolidEdge.Basic
         }
         private void GetPrimaryClass(Dimension SEDim)
         {
-            bool isOk;
             SEClassFits fits = null;
             if (File.Exists(SEClassesFile))
             {
                 fits = new SEClassFits();
                 fits.FitsFileName = SEClassesFile;
-                isOk = fits.GetFitTolerance(Value, _Class, out _UpperTolText, out _LowerTolText);
+                fits.GetFitTolerance(Value, _Class, out _UpperTolText, out _LowerTolText);
                 fits = null;
             }
             else

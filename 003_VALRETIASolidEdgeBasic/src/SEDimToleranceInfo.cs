@@ -301,9 +301,7 @@ namespace VALRETIA.SolidEdge.Basic
 
 		public double ToRoundedInternalValue(double InternalUnitsValue, int decimals)
 		{
-			double R = InternalUnitsValue * _ValueFactor;
-			double RR = System.Math.Round(R, decimals);
-			return RR / _ValueFactor;
+			return System.Math.Round(InternalUnitsValue * _ValueFactor, decimals) / _ValueFactor;
 		}
 
 		public double ToUserDisplayValue(double InternalValue)
