@@ -17,26 +17,26 @@ namespace ToleranceInfo
     {
         static int Main(string[] args)
         {
-            List<string> a = new List<string>(args);
-            if (a.Count >= 3 && a[0] == "-holes")
+            List<string> arguments = new List<string>(args);
+            if (arguments.Count >= 3 && arguments[0] == "-holes")
             {
-                clsSEHoles holes = new clsSEHoles { HolesFileName = a[1] };
-                if (a.Count > 3)
-                    holes.MeasureSystem = (clsSEHoles.MeasureSystemType)Enum.Parse(typeof(clsSEHoles.MeasureSystemType), a[3], true);
-                double diameter = double.Parse(a[2], CultureInfo.InvariantCulture);
+                clsSEHoles holes = new clsSEHoles { HolesFileName = arguments[1] };
+                if (arguments.Count > 3)
+                    holes.MeasureSystem = (clsSEHoles.MeasureSystemType)Enum.Parse(typeof(clsSEHoles.MeasureSystemType), arguments[3], true);
+                double diameter = double.Parse(arguments[2], CultureInfo.InvariantCulture);
                 Console.WriteLine("Threads: " + string.Join(", ", holes.GetThreads(diameter)));
                 Console.WriteLine("Thread classes: " + string.Join(", ", holes.GetThreadClasses(diameter)));
                 return 0;
             }
             object fits = null;
             new Application().GetGlobalParameter(ApplicationGlobalConstants.seApplicationGlobalPropertyDefinitions, ref fits);
-            int f = a.IndexOf("-fits");
-            if (f >= 0 && f + 1 < a.Count)
+            int fitsOption = arguments.IndexOf("-fits");
+            if (fitsOption >= 0 && fitsOption + 1 < arguments.Count)
             {
-                fits = a[f + 1];
-                a.RemoveRange(f, 2);
+                fits = arguments[fitsOption + 1];
+                arguments.RemoveRange(fitsOption, 2);
             }
-            if (a.Count < 2)
+            if (arguments.Count < 2)
             {
                 Console.Error.WriteLine("usage: ToleranceInfo <value mm> <display type> [<upper> <lower> | <class> [<shaft class>]] [-fits <file>]"
                                         + Environment.NewLine + "       ToleranceInfo -holes <holes table> <diameter> [Metric|Inch]");
@@ -45,19 +45,19 @@ namespace ToleranceInfo
 
             Dimension dim = new Dimension
             {
-                Value = double.Parse(a[0], CultureInfo.InvariantCulture) / 1000,
-                DisplayType = (DimDispTypeConstants)Enum.Parse(typeof(DimDispTypeConstants), a[1])
+                Value = double.Parse(arguments[0], CultureInfo.InvariantCulture) / 1000,
+                DisplayType = (DimDispTypeConstants)Enum.Parse(typeof(DimDispTypeConstants), arguments[1])
             };
-            if (a.Count > 2 && char.IsLetter(a[2][0]))
+            if (arguments.Count > 2 && char.IsLetter(arguments[2][0]))
             {
                 dim.UseStandardLimitAndFitTolerance = true;
-                dim.PrimaryToleranceSymbol = dim.HoleClassString = a[2];
-                if (a.Count > 3) dim.ShaftClassString = a[3];
+                dim.PrimaryToleranceSymbol = dim.HoleClassString = arguments[2];
+                if (arguments.Count > 3) dim.ShaftClassString = arguments[3];
             }
-            else if (a.Count > 3)
+            else if (arguments.Count > 3)
             {
-                dim.PrimaryUpperTolerance = a[2];
-                dim.PrimaryLowerTolerance = a[3];
+                dim.PrimaryUpperTolerance = arguments[2];
+                dim.PrimaryLowerTolerance = arguments[3];
             }
 
             SEDimInfo.ShowTrailingZeros = true;
