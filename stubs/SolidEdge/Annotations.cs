@@ -228,9 +228,9 @@ namespace SolidEdgeFrameworkSupport_VALRETIA
         public void Range(ref double x1, ref double y1, ref double x2, ref double y2)
         {
             if (List.Count == 0) throw new InvalidOperationException("The group " + UserDefinedName + " is empty.");
-            double a = double.MaxValue, b = double.MaxValue, c = double.MinValue, d = double.MinValue;
-            foreach (TextBox box in List) box.Range(ref a, ref b, ref c, ref d);
-            x1 = a; y1 = b; x2 = c; y2 = d;
+            double minX = double.MaxValue, minY = double.MaxValue, maxX = double.MinValue, maxY = double.MinValue;
+            foreach (TextBox box in List) box.Range(ref minX, ref minY, ref maxX, ref maxY);
+            x1 = minX; y1 = minY; x2 = maxX; y2 = maxY;
         }
 
         internal static Group Read(Sheet sheet, XElement e, string layer)
