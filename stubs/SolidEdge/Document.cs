@@ -12,6 +12,7 @@ using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Xml.Linq;
+using SolidEdgeConstants_VALRETIA;
 using SolidEdgeFrameworkSupport_VALRETIA;
 using SolidEdgeStandIn;
 
@@ -312,8 +313,9 @@ namespace SolidEdgeFramework_VALRETIA
         /// <summary>Sets the physical property variables (SI values), adding them when missing, as computing the properties does.</summary>
         internal void SetPhysical(double mass, double volume, double area)
         {
-            foreach (var (name, type, value) in new[] { ("Mass", 3, mass), ("Volume", 56, volume), ("Surface_Area", 13, area) })
-                ((Translate(name) as variable) ?? Add(name, "0", type)).Value = value;
+            foreach (var (name, type, value) in new[] { ("Mass", UnitTypeConstants.igUnitMass, mass), ("Volume", UnitTypeConstants.igUnitVolume, volume),
+                                                        ("Surface_Area", UnitTypeConstants.igUnitArea, area) })
+                ((Translate(name) as variable) ?? Add(name, "0", (int)type)).Value = value;
         }
 
         /// <summary>The value a formula sees for a name.</summary>
