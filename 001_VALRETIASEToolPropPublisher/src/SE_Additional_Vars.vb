@@ -183,7 +183,8 @@ Module SE_Additional_Vars
     ''' </summary>
     Private Function GetVariableUOM(ByVal varElement As VarSplitElement, ByVal Var As variable) As Boolean
         Select Case Var.UnitsType
-            Case 1, 3, 4, 13, 37, 56, 58
+            Case seUnitOfMeasureTypeConstants.seLinearDistanceUnits, seUnitOfMeasureTypeConstants.seMassUnits, seUnitOfMeasureTypeConstants.seTimeUnits, seUnitOfMeasureTypeConstants.seSurfaceUnits,
+                 seUnitOfMeasureTypeConstants.seLinearVelocityUnits, seUnitOfMeasureTypeConstants.seVolumeUnits, seUnitOfMeasureTypeConstants.seEmpty
                 varElement.UnitType = Var.UnitsType
                 Return True
             Case Else

@@ -76,18 +76,18 @@ Module SE_Asm
             '- Mass
             _MassPublish.VariableName = "Mass"
             _MassPublish.VariablePublishName = .MassPropertyName
-            _MassPublish.UnitType = 3
+            _MassPublish.UnitType = seUnitOfMeasureTypeConstants.seMassUnits
 
             '- Volume
             _VolumePublish.VariableName = "Volume"
             _VolumePublish.VariablePublishName = .VolumePropertyName
-            _VolumePublish.UnitType = 56
+            _VolumePublish.UnitType = seUnitOfMeasureTypeConstants.seVolumeUnits
 
             '- Surface
             _ToolSurfaceVarName = .SurfaceVariableName.Trim
             _SurfacePublish.VariableName = "Surface_Area"
             _SurfacePublish.VariablePublishName = .SurfacePropertyName
-            _SurfacePublish.UnitType = 13
+            _SurfacePublish.UnitType = seUnitOfMeasureTypeConstants.seSurfaceUnits
 
             ' Both body flags are cleared first, so only the selected surface mode turns them on.
             _ParSurfaceEnabled = False
@@ -529,7 +529,7 @@ Module SE_Asm
                                         Dim d As Double
                                         Dim oStaticsPart As SolidEdgeGeometry.Body = Nothing
 
-                                        If (oModel.BodyType = 1) And bDoPARSurf Then
+                                        If (oModel.BodyType = AddBodyTypeConstants.igBodyTypeSolid) And bDoPARSurf Then
                                             oStaticsPart = TryCast(oModel.Body, SolidEdgeGeometry.Body)
                                             d = GetBodySurface(oStaticsPart, oOccDoc.Name)
                                             ' Bodies are added only while no surface comment is
@@ -541,7 +541,7 @@ Module SE_Asm
                                             End If
                                             ReleaseCOM(oStaticsPart)
                                             oStaticsPart = Nothing
-                                        ElseIf (oModel.BodyType = 2) And bDoPSMSurf Then
+                                        ElseIf (oModel.BodyType = AddBodyTypeConstants.igBodyTypeSheetMetal) And bDoPSMSurf Then
 
                                             oStaticsPart = TryCast(oModel.Body, SolidEdgeGeometry.Body)
                                             d = GetBodySurface(oStaticsPart, oOccDoc.Name)

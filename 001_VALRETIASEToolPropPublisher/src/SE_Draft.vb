@@ -36,7 +36,7 @@ Module SE_Draft
         Dim con As ToolGlobalPropertiesModel = GConfig.GlobalConfigModel
 
         _MainView.VariableName = con.DraftMainScaleVariableName
-        _MainView.UnitType = 58
+        _MainView.UnitType = seUnitOfMeasureTypeConstants.seEmpty
         _MainView.PropValName = con.DraftMainScalePropertyNumName
         ' Names are trimmed, so a name made only of spaces counts as empty and disables its
         ' output.

@@ -32,17 +32,17 @@ Friend Module SE_Physikalisch
         ' Mass
         _MassPublish.VariableName = "Mass"
         _MassPublish.VariablePublishName = c.MassPropertyName
-        _MassPublish.UnitType = 3
+        _MassPublish.UnitType = seUnitOfMeasureTypeConstants.seMassUnits
         ' Volume
         _VolumePublish.VariableName = "Volume"
         _VolumePublish.VariablePublishName = c.VolumePropertyName
-        _VolumePublish.UnitType = 56
+        _VolumePublish.UnitType = seUnitOfMeasureTypeConstants.seVolumeUnits
         ' Surface
         _SurfacePublish.VariableName = "Surface_Area"
         _SurfacePublish.VariablePublishName = c.SurfacePropertyName
         ' The same unit type 13 is passed for the tool surface variable in
         ' SetPartDocPhysicalAttributes, so both must be changed together.
-        _SurfacePublish.UnitType = 13
+        _SurfacePublish.UnitType = seUnitOfMeasureTypeConstants.seSurfaceUnits
 
         ' read Surface variable name for asm sum value AND for .ini export
         _ToolSurfaceVarName = c.SurfaceVariableName.Trim
@@ -238,13 +238,13 @@ Friend Module SE_Physikalisch
             ' 1]. A failed read is ignored and leaves the value at 0.0.
             If Accuracy <= 0 Or Accuracy > 1 Then
                 Try
-                    CType(oDoc, SolidEdgePart.PartDocument).GetGlobalParameter(CType(2, SolidEdgePart.PartGlobalConstants), dAccuracy)
+                    CType(oDoc, SolidEdgePart.PartDocument).GetGlobalParameter(SolidEdgePart.PartGlobalConstants.igPartAccuracy, dAccuracy)
                 Catch ex As Exception
 
                 End Try
             End If
             Try
-                CType(oDoc, SolidEdgePart.PartDocument).GetGlobalParameter(CType(1, SolidEdgePart.PartGlobalConstants), dDensity)
+                CType(oDoc, SolidEdgePart.PartDocument).GetGlobalParameter(SolidEdgePart.PartGlobalConstants.igPartDensity, dDensity)
             Catch ex As Exception
 
             End Try
@@ -252,13 +252,13 @@ Friend Module SE_Physikalisch
          Or oDoc.Type = SolidEdgeFramework.DocumentTypeConstants.igSyncSheetMetalDocument Then
             If Accuracy <= 0 Or Accuracy > 1 Then
                 Try
-                    CType(oDoc, SolidEdgePart.SheetMetalDocument).GetGlobalParameter(CType(2, SolidEdgePart.SheetMetalGlobalConstants), dAccuracy)
+                    CType(oDoc, SolidEdgePart.SheetMetalDocument).GetGlobalParameter(SolidEdgePart.SheetMetalGlobalConstants.igSheetMetalAccuracy, dAccuracy)
                 Catch ex As Exception
 
                 End Try
             End If
             Try
-                CType(oDoc, SolidEdgePart.SheetMetalDocument).GetGlobalParameter(CType(1, SolidEdgePart.SheetMetalGlobalConstants), dDensity)
+                CType(oDoc, SolidEdgePart.SheetMetalDocument).GetGlobalParameter(SolidEdgePart.SheetMetalGlobalConstants.igSheetMetalDensity, dDensity)
             Catch ex As Exception
 
             End Try
@@ -351,7 +351,7 @@ Friend Module SE_Physikalisch
             ' The unit type 13 matches _SurfacePublish.UnitType, so the tool variable and the
             ' regular surface variable use the same unit. The variable is published under the
             ' surface property name.
-            oVar = VALRETIA.SolidEdge.Model.SEVariables.CreateVariable(oDoc, _ToolSurfaceVarName, 13, _SurfacePublish.VariablePublishName, IIf(surf > 0, "VALRETIA AdvPropPublisher, published this variable", "VALRETIA AdvPropPublisher, value not valid").ToString, False)
+            oVar = VALRETIA.SolidEdge.Model.SEVariables.CreateVariable(oDoc, _ToolSurfaceVarName, seUnitOfMeasureTypeConstants.seSurfaceUnits, _SurfacePublish.VariablePublishName, IIf(surf > 0, "VALRETIA AdvPropPublisher, published this variable", "VALRETIA AdvPropPublisher, value not valid").ToString, False)
             If oVar IsNot Nothing Then
                 ' The value is written only when it differs, so an unchanged surface does not
                 ' touch the variable.
@@ -422,8 +422,8 @@ BypassUpdate:
             Dim ps As SolidEdgePart.PhysicalPropertiesStatusConstants
             ps = PartPhysicalStatus(oDocument)
             ' 26.08.2021
-            If ps = 0 Then
-            ElseIf ps = 2 Then
+            If ps = SolidEdgePart.PhysicalPropertiesStatusConstants.igPhysicalPropertiesNone Then
+            ElseIf ps = SolidEdgePart.PhysicalPropertiesStatusConstants.igPhysicalPropertiesUserDefined Then
                 GetUserPhysicalProp(oDocument, dMass, dVolume, dSurface)
                 ' The density is derived from the user-entered values, e.g. mass 7.85 and volume
                 ' 0.001 give 7850, then 7.85 after the division by 1000. Double division does not

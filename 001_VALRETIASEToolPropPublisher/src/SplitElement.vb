@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Public Class SplitElement
     Private Const DEF_ROUND As Integer = 6
 
-    Private _SEUnitType As Integer = 1
+    Private _SEUnitType As Integer = seUnitOfMeasureTypeConstants.seLinearDistanceUnits
     Private _PValName As String = ""
     Private _PRawValName As String = ""
     Private _PColName As String = "Custom"

@@ -645,8 +645,7 @@ Class ToolGlobalPropertiesINI
                     ret = DefaultValue
                 Else
                     Dim datetemp As New DateTime(1900, 1, 1)
-                    ' The 0 is DateTimeStyles.None.
-                    If DateTime.TryParse(val.ToString, culInvariant, 0, datetemp) Then
+                    If DateTime.TryParse(val.ToString, culInvariant, System.Globalization.DateTimeStyles.None, datetemp) Then
                         ret = datetemp
                     End If
                 End If
