@@ -300,7 +300,7 @@ Friend Class PropertiesIntern
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
         ' The enumerator walks the live list in key order. Adding or clearing entries during
         ' enumeration shifts its positions.
-        Return CType(New PropertyInternEnumerator(Me._PropertiesList), System.Collections.IEnumerator)
+        Return New PropertyInternEnumerator(Me._PropertiesList)
     End Function
 #End Region
 

@@ -567,7 +567,7 @@ Module SE_Asm
                                         sActDocumentName = oOccDoc.Name
                                         bGeoVersionChangedTemp = IsDocumentGeoChanged(oOccDoc)
 
-                                        oOccAsmPhysical = CType(TryCast(oOccurrenceVisit.OccurrenceDocument, SolidEdgeAssembly.AssemblyDocument), SolidEdgeAssembly.AssemblyDocument).PhysicalProperties
+                                        oOccAsmPhysical = TryCast(oOccurrenceVisit.OccurrenceDocument, SolidEdgeAssembly.AssemblyDocument).PhysicalProperties
 
                                         ' A sub-assembly's surface is taken only when its physical
                                         ' properties are current and its geometry is unchanged.
@@ -788,7 +788,7 @@ Module SE_Asm
         g_Logging.WriteLog(3, "scan: " & oASMDocument.FullName)
         g_Logging.WriteLog(3, "Force Calculation: " & ForceRecalculation & ", only ASMs: " & OnlyAsmNodes & ", Visit all nodes: " & bVisitEachNode)
 
-        ColOccurences = CType(oASMDocument.Occurrences, SolidEdgeAssembly.Occurrences)
+        ColOccurences = oASMDocument.Occurrences
         StartProcessOccurrences = ProcessAsmOccurrences(ColOccurences, 1, ForceRecalculation, OnlyAsmNodes, bVisitEachNode)
 
         ReleaseCOM(ColOccurences)

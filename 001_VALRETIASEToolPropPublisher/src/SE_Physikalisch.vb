@@ -324,7 +324,7 @@ Friend Module SE_Physikalisch
         ' Even when the calculation fails, the zeroed values are still written to the variables
         ' and properties below, with the description switched to "value not valid".
         If Not GetModelPhysicalProps1(oDoc, mass, vol, surf, acc, DensityValue, doUpdate) Then
-            g_Logging.WriteLog("PHYS", 1, "phys.props. calculation fail in " & oDoc.FullName.ToString)
+            g_Logging.WriteLog("PHYS", 1, "phys.props. calculation fail in " & oDoc.FullName)
         Else
             res = True
         End If
@@ -447,7 +447,7 @@ BypassUpdate:
             ' Otherwise the function returns False with all values left at 0.
             If ct1 > 0 Or ct2 > 0 Then
                 Dim oModels As SolidEdgePart.Models
-                oModels = Multibody.GetDesignModels(CType(oDocument, SolidEdgeFramework.SolidEdgeDocument))
+                oModels = Multibody.GetDesignModels(oDocument)
 
                 Dim rho1 As Double = dPartDensity
                 Dim acc1 As Double = AccuracyValue

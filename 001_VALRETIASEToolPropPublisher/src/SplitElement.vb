@@ -359,10 +359,8 @@ Public Class VarSplitElement : Inherits SplitElement
     End Property
 
     Public Overrides Function ToString() As String
-        Dim temp As String = String.Format("Variable:<{0}>{1}({2}){3} => {4}", VariableName, IIf(VariableDelete, "/delete", ""), UnitType, _
+        Return String.Format("Variable:<{0}>{1}({2}){3} => {4}", VariableName, IIf(VariableDelete, "/delete", ""), UnitType, _
                                            IIf(VariablePublishEnabled, String.Format(" publish:<{0}>", VariablePublishName), " no publish"), _
                                            MyBase.ToString())
-
-        Return temp
     End Function
 End Class

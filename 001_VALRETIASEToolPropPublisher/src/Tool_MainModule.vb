@@ -278,7 +278,7 @@ Module Tool_Commons
                         If _ProgOptions.GlobalConfigMain.EnablePhysical Then
                             g_Logging.WriteLog("APP ", 2, "Calculate Part Physical: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
 
-                            SetStatusBar(oApp, 1, oDoc.Name.ToString)
+                            SetStatusBar(oApp, 1, oDoc.Name)
                             ' The physical step must run first, because its result is passed to
                             ' the sheet metal step as ChangeFlat.
                             ChangeFlat = SE_Physikalisch.SetPartPhysicalAttributes(ThisPart, ForceRecalculation)
@@ -288,7 +288,7 @@ Module Tool_Commons
                         If _ProgOptions.GlobalConfigMain.EnableSheetMetal Then
                             g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Properties in Part: " & oDoc.Name)
 
-                            SetStatusBar(oApp, 3, oDoc.Name.ToString)
+                            SetStatusBar(oApp, 3, oDoc.Name)
                             ChangeSM = SE_SheetMetal.SetSheetMetalAttributes(oDoc, ChangeFlat)
 
                         End If
@@ -313,7 +313,7 @@ Module Tool_Commons
                         If _ProgOptions.GlobalConfigMain.EnablePhysical Then
                             g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Physical: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
 
-                            SetStatusBar(oApp, 2, oDoc.Name.ToString)
+                            SetStatusBar(oApp, 2, oDoc.Name)
 
                             ChangeFlat = SE_Physikalisch.SetPartPhysicalAttributes(SMp, ForceRecalculation)
 
@@ -323,7 +323,7 @@ Module Tool_Commons
                         If _ProgOptions.GlobalConfigMain.EnableSheetMetal Then
                             g_Logging.WriteLog("APP ", 2, "Calculate SheetMetal Properties: " & oDoc.Name)
 
-                            SetStatusBar(oApp, 3, oDoc.Name.ToString)
+                            SetStatusBar(oApp, 3, oDoc.Name)
                             ChangeSM = SE_SheetMetal.SetSheetMetalAttributes(oDoc, ChangeFlat)
 
                         End If
@@ -350,7 +350,7 @@ Module Tool_Commons
                         If _ProgOptions.GlobalConfigMain.EnableAssembly Then
                             g_Logging.WriteLog("APP ", 2, "Calculate Asm Properties: " & oDoc.Name & IIf(oDoc.ReadOnly, ", is read only", ", is writable").ToString)
 
-                            SetStatusBar(oApp, 4, oDoc.Name.ToString)
+                            SetStatusBar(oApp, 4, oDoc.Name)
                             ChangeSM = SE_Asm.SetAsmPhysicalAttributes(ASM, ForceRecalculation)
 
                             If ChangeSM Then

@@ -330,7 +330,7 @@ Public Class VALRETIATool
         Dim doc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument = TryCast(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
         If doc IsNot Nothing Then
 
-            g_Logging.WriteLog("EVNT", LogLevels.Event_PLC, LogLevels.General, "BeforeDocumentSave  " & CType(theDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument).Name)
+            g_Logging.WriteLog("EVNT", LogLevels.Event_PLC, LogLevels.General, "BeforeDocumentSave  " & doc.Name)
 
             ' A save under a name other than the last one seen also counts as a first save.
             ' AfterDocumentSave clears the flag again.
