@@ -511,7 +511,7 @@ Friend Class PropDialog
 #End Region
 #Region "Form Button events"
     Private Sub BtnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnOK.Click
-        Dim Err As Boolean
+        Dim AllFieldsFilled As Boolean
 
         'Update Material information
         If Not CboMaterial Is Nothing Then
@@ -526,10 +526,10 @@ Friend Class PropDialog
             End If
         End If
 
-        Err = UpdatePropListFromForm(True)
-        ' Err is True only when every required field is filled. Otherwise the dialog stays open
+        AllFieldsFilled = UpdatePropListFromForm(True)
+        ' AllFieldsFilled is True only when every required field is filled. Otherwise the dialog stays open
         ' after the message boxes, and Solid Edge is activated in both cases.
-        If Err Then
+        If AllFieldsFilled Then
             Me.Hide()
             Me.Close()
         End If
@@ -628,7 +628,7 @@ Friend Class PropDialog
         End If
     End Function
 
-    Private Sub ContextMenuStrip1_ItemClicked(sender As Object, e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ContextMenuMaterialTables.ItemClicked
+    Private Sub ContextMenuMaterialTables_ItemClicked(sender As Object, e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ContextMenuMaterialTables.ItemClicked
         Dim Index As Integer = CType(CType(e.ClickedItem, ToolStripMenuItem).Tag, Integer)
         For i = 0 To ContextMenuMaterialTables.Items.Count - 1
             CType(ContextMenuMaterialTables.Items(i), ToolStripMenuItem).Checked = (i = Index)

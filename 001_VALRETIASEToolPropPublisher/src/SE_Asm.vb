@@ -1037,7 +1037,7 @@ Module SE_Asm
     Private Function getVariableValue(ByVal oDocument As SolidEdgeFramework.SolidEdgeDocument, ByVal sVarName As String, ByVal sValidComment As String, ByRef VarError As VariableReturnStatus, ByRef sSourceComment As String) As Double
         Dim oResult As Object = Nothing
         Dim oVariables As Variables = Nothing
-        Dim oDimension2 As SolidEdgeFramework.variable
+        Dim oVariable As SolidEdgeFramework.variable
 
         g_Logging.IndentLog()
         g_Logging.LoggingModule = "ASM "
@@ -1056,18 +1056,18 @@ Module SE_Asm
                     getVariableValue = 0
                     _ColErrorFiles.Add(VALRETIATool.MyNls.GetNLString("Messages.ErrVariable", lLoc, sVarName, oDocument.Name), oDocument.Name)
                 Else
-                    oDimension2 = CType(oResult, SolidEdgeFramework.variable)
-                    getVariableValue = oDimension2.Value
+                    oVariable = CType(oResult, SolidEdgeFramework.variable)
+                    getVariableValue = oVariable.Value
                     ' Zero counts as valid, and only negative values are rejected.
                     If getVariableValue < 0 Then
-                        sSourceComment = oDimension2.GetComment
+                        sSourceComment = oVariable.GetComment
                         VarError = VariableReturnStatus.InvalidValue
                         _ColErrorFiles.Add(sSourceComment & VALRETIATool.MyNls.GetNLString("Messages.ErrVariableValue", lLoc, sVarName, getVariableValue.ToString, oDocument.Name), oDocument.Name)
                     Else
                         If sValidComment = "" Then
                             VarError = VariableReturnStatus.ValidValue
                         Else
-                            Dim sComment As String = oDimension2.GetComment
+                            Dim sComment As String = oVariable.GetComment
                             If sComment <> sValidComment Then
                                 VarError = VariableReturnStatus.InvalidValue
                             Else
@@ -1094,7 +1094,7 @@ Module SE_Asm
 
         Dim oResult As Object = Nothing
         Dim oVariables As Variables = Nothing
-        Dim oDimension2 As SolidEdgeFramework.variable
+        Dim oVariable As SolidEdgeFramework.variable
 
         g_Logging.IndentLog()
         g_Logging.LoggingModule = "ASM "
@@ -1104,8 +1104,8 @@ Module SE_Asm
                 oVariables = TryCast(oDocument.Variables, SolidEdgeFramework.Variables)
                 oResult = oVariables.Translate(sVarName)
                 If Not (oResult) Is Nothing Then
-                    oDimension2 = CType(oResult, SolidEdgeFramework.variable)
-                    oDimension2.SetComment(sComment)
+                    oVariable = CType(oResult, SolidEdgeFramework.variable)
+                    oVariable.SetComment(sComment)
                     g_Logging.WriteLog(2, "Change Variable Comment (" & oDocument.Name & "), " & sVarName & ": " & sComment)
                 End If
             End If

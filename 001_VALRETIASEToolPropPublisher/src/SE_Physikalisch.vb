@@ -323,7 +323,7 @@ Friend Module SE_Physikalisch
 
         ' Even when the calculation fails, the zeroed values are still written to the variables
         ' and properties below, with the description switched to "value not valid".
-        If Not GetModelPhysicalProps1(oDoc, mass, vol, surf, acc, DensityValue, doUpdate) Then
+        If Not GetModelPhysicalProps(oDoc, mass, vol, surf, acc, DensityValue, doUpdate) Then
             g_Logging.WriteLog("PHYS", 1, "phys.props. calculation fail in " & oDoc.FullName)
         Else
             res = True
@@ -396,7 +396,7 @@ BypassUpdate:
 
     '
     ' get part/sm physical properties (mass/volume/surface) by standard way
-    Private Function GetModelPhysicalProps1(ByVal oDocument As SolidEdgeFramework.SolidEdgeDocument, ByRef dMass As Double, ByRef dVolume As Double, ByRef dSurface As Double, ByRef dAccuracy As Double, ByRef dDensity As Double, ByRef bDoUpdate As Boolean) As Boolean
+    Private Function GetModelPhysicalProps(ByVal oDocument As SolidEdgeFramework.SolidEdgeDocument, ByRef dMass As Double, ByRef dVolume As Double, ByRef dSurface As Double, ByRef dAccuracy As Double, ByRef dDensity As Double, ByRef bDoUpdate As Boolean) As Boolean
 
 
         ' returns physical properties values (if calculated/updated)
@@ -415,7 +415,7 @@ BypassUpdate:
         dMass = 0
         dVolume = 0
         dSurface = 0
-        GetModelPhysicalProps1 = False
+        GetModelPhysicalProps = False
         ' Any exception is swallowed. The result stays False, because True is only assigned after
         ' a successful read, but outputs assigned before the exception keep their values.
         Try
@@ -437,15 +437,15 @@ BypassUpdate:
             Dim dPartDensity As Double
             dPartDensity = PartDensity(oDocument, AccuracyValue)
             dDensity = dPartDensity
-            Dim ct1 As Integer
-            Dim ct2 As Integer
-            Dim ct3 As Integer
-            Dim ct4 As Integer
-            Dim isMulti As Boolean = Multibody.IsMultiBody(oDocument, ct1, ct2, ct3, ct4, False)
+            Dim partCount As Integer
+            Dim sheetMetalCount As Integer
+            Dim constrCount As Integer
+            Dim flatCount As Integer
+            Dim isMulti As Boolean = Multibody.IsMultiBody(oDocument, partCount, sheetMetalCount, constrCount, flatCount, False)
 
-            ' Physical properties are only read when IsMultiBody reports ct1 or ct2 above zero.
+            ' Physical properties are only read when IsMultiBody reports partCount or sheetMetalCount above zero.
             ' Otherwise the function returns False with all values left at 0.
-            If ct1 > 0 Or ct2 > 0 Then
+            If partCount > 0 Or sheetMetalCount > 0 Then
                 Dim oModels As SolidEdgePart.Models
                 oModels = Multibody.GetDesignModels(oDocument)
 
@@ -460,7 +460,7 @@ BypassUpdate:
                     ' The division by 1000 turns the model density into kg/dm3, matching the later
                     ' log text, e.g. 7850 becomes 7.85.
                     dDensity = rho1 / 1000
-                    GetModelPhysicalProps1 = True
+                    GetModelPhysicalProps = True
                 Else
                     ' not current
                     dDensity = rho1 / 1000
@@ -482,11 +482,11 @@ BypassUpdate:
                             dVolume = 0
                             dSurface = 0
                             dDensity = 0
-                            GetModelPhysicalProps1 = False
+                            GetModelPhysicalProps = False
                         Else
                             dAccuracy = acc1
                             dDensity = rho1 / 1000
-                            GetModelPhysicalProps1 = True
+                            GetModelPhysicalProps = True
                             g_Logging.WriteLog("PHYS", 3, "Get Physical Props, aktualisiert mit : " & dDensity.ToString & " kg/dm3")
                         End If
 
@@ -494,7 +494,7 @@ BypassUpdate:
                         dMass = 0
                         dVolume = 0
                         dSurface = 0
-                        GetModelPhysicalProps1 = False
+                        GetModelPhysicalProps = False
                     End If
                 End If
                 ReleaseCOM(oModels)

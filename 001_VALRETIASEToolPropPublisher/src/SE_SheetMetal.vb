@@ -157,14 +157,14 @@ Module SE_SheetMetal
         If ForceRecalculation Or bDocGeoChanged Then
 
             Dim lFoldedCount As Integer
-            Dim lFoldedActive As Integer
+            Dim lPartCount As Integer
             Dim lFlatCount As Integer
-            Dim lFlatActive As Integer
-            Dim bFlatActive As Boolean
-            ' IsMultiBody fills the folded and flat body counts, their active indexes and the
-            ' flat-active flag through its ByRef arguments. The branches below rely on these
+            Dim lConstrCount As Integer
+            Dim bDesignModelActive As Boolean
+            ' IsMultiBody fills the part, folded, construction and flat body counts and the
+            ' design-model-active flag through its ByRef arguments. The branches below rely on these
             ' values, not only on the returned flag.
-            Dim hasSheetmetal = Multibody.IsMultiBody(oDoc, lFoldedActive, lFoldedCount, lFlatActive, lFlatCount, bFlatActive)
+            Dim hasSheetmetal = Multibody.IsMultiBody(oDoc, lPartCount, lFoldedCount, lConstrCount, lFlatCount, bDesignModelActive)
             Dim bGetSheetMetalProps As Boolean
 
             If hasSheetmetal Then
@@ -182,8 +182,8 @@ Module SE_SheetMetal
                     bModelChanged = False
                 End If
             Else
-                ' bFlatActive is a copy from the ini
-                If bFlatActive Then
+                ' bDesignModelActive is a copy from the ini
+                If bDesignModelActive Then
                     If lFoldedCount > 0 Then
                         g_Logging.WriteLog("PSM ", 2, "Begin SheetMetal properties: " & oDoc.Name)
                         bGetSheetMetalProps = True
