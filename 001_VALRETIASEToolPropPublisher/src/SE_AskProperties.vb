@@ -44,21 +44,21 @@ Friend Module SE_AskProperties
          DialogData.sCustomer = .Customer
 
          Dim Standard As Boolean = True
-         Dim Mapping As PropertyField
+         Dim PropField As PropertyField
          ' PropFields keeps the order of the configured fields. Entries whose name has no
          ' "collection|name" form are skipped.
          For Each DlgField As DialogField In .DialogFields
-            Mapping = New PropertyField
-            Mapping.SetPropertyName(DlgField.PropertyName, "|"c)
-            If (Mapping.PropName <> "") Then
+            PropField = New PropertyField
+            PropField.SetPropertyName(DlgField.PropertyName, "|"c)
+            If (PropField.PropName <> "") Then
                ' Standard is passed ByRef and SetOptions clears it at the first MATERIAL option,
                ' so only the first such field becomes the material field.
-               Mapping.SetOptions(DlgField.FieldOptions, ";"c, Standard)
-               Mapping.DisplayName = DlgField.PropertyTitle
-               Mapping.DefaultValue = DlgField.DefaultValue
-               Mapping.ValueRequired = DlgField.Mandatory
-               Mapping.FilenameConnect = DlgField.FilenameConnect
-               PropFields.Add(Mapping)
+               PropField.SetOptions(DlgField.FieldOptions, ";"c, Standard)
+               PropField.DisplayName = DlgField.PropertyTitle
+               PropField.DefaultValue = DlgField.DefaultValue
+               PropField.ValueRequired = DlgField.Mandatory
+               PropField.FilenameConnect = DlgField.FilenameConnect
+               PropFields.Add(PropField)
             End If
          Next
       End With
