@@ -22,11 +22,11 @@ Friend Module ExtensionsEnum
     Friend Function GetByEnumDescription(EnumConstant As [Enum], Descr As String) As Integer
 
         ' Only the enum type of EnumConstant is used. Its own value is ignored.
-        Dim a As Object = [Enum].GetValues(EnumConstant.GetType())
+        Dim EnumValues As Object = [Enum].GetValues(EnumConstant.GetType())
 
-        For i As Integer = 0 To a.length - 1
-            If GetEnumDescription(CType(a(i), [Enum])) = Descr Then
-                Return CType(a(i), Integer)
+        For i As Integer = 0 To EnumValues.length - 1
+            If GetEnumDescription(CType(EnumValues(i), [Enum])) = Descr Then
+                Return CType(EnumValues(i), Integer)
             End If
         Next
         ' 0 means no description matched, which cannot be told apart from a member whose value is
@@ -38,10 +38,10 @@ Friend Module ExtensionsEnum
     <Runtime.CompilerServices.Extension>
     Friend Function HasEnumDescription(EnumConstant As [Enum], Descr As String) As Boolean
 
-        Dim a As Object = [Enum].GetValues(EnumConstant.GetType())
+        Dim EnumValues As Object = [Enum].GetValues(EnumConstant.GetType())
 
-        For i As Integer = 0 To a.length - 1
-            If GetEnumDescription(CType(a(i), [Enum])) = Descr Then
+        For i As Integer = 0 To EnumValues.length - 1
+            If GetEnumDescription(CType(EnumValues(i), [Enum])) = Descr Then
                 Return True
             End If
         Next
