@@ -418,14 +418,14 @@ Module Tool_Commons
 
                     'MapModification
                     Dim TempValue = ""
-                    Dim OldAutor As String = SEProperties.GetDocPropertyByID(oDoc, SEProperties.eFileProperties.AuthorProperty, TempValue)
+                    Dim OldAutor As String = SEProperties.GetDocPropertyByID(oDoc, SEProperties.eFileProperties.Author, TempValue)
                     ' The author is replaced only on the first save or when it is empty; otherwise
                     ' it is kept.
                     If IsFirstSave Or (OldAutor = "") Then
                         Dim NewName As String = GetUserName()
                         Dim NewAutor As String = _ProgOptions.GlobalConfigExtended.GetUserByName(NewName)
                         g_Logging.WriteLog("MAP ", 2, String.Format("Change Autor: {0} ({1}) ", NewAutor, NewName))
-                        SEProperties.SetDocPropertyByID(oDoc, SEProperties.eFileProperties.AuthorProperty, NewAutor)
+                        SEProperties.SetDocPropertyByID(oDoc, SEProperties.eFileProperties.Author, NewAutor)
                     Else
                         g_Logging.WriteLog("MAP ", 2, String.Format("No Author change"))
                     End If

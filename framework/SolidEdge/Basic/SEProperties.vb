@@ -7,10 +7,9 @@ Namespace VALRETIA.SolidEdge.Basic
     ''' </summary>
     Public Module SEProperties
 
-        ''' <summary>File properties by identity. Author and AuthorProperty name the same one.</summary>
+        ''' <summary>File properties by identity.</summary>
         Public Enum eFileProperties
             Author = 1
-            AuthorProperty = Author
         End Enum
 
         Private Function FindProperty(doc As Object, collection As String, name As String) As Object
